@@ -1,0 +1,6 @@
+''' <summary>
+''' Designer-built form; controls and layout live in the designer partial.
+''' </summary>
+Public Class Form1
+
+End Class
