@@ -60,7 +60,7 @@ Public Class Form1
                         ' the Catch below is empty.
                         Dim contents As String = "Test|Test|Test"
                         Try
-                            Dim sr As New StreamReader(My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\info.txt")
+                            Dim sr As New StreamReader(output_dir & "\info.txt")
                             contents = sr.ReadLine()
                             sr.Close()
                         Catch ex As Exception

@@ -60,11 +60,11 @@ Module shared_Error
     Private Sub SendMail(ByVal ex As Exception)
 
         Try
-            Dim SmtpServer As New System.Net.Mail.SmtpClient("smtp.gmail.com", 587)
+            Dim SmtpServer As New System.Net.Mail.SmtpClient(My.Settings.sMailHost, My.Settings.iMailPort)
             Dim SmtpMail As New System.Net.Mail.MailMessage
 
             SmtpServer.Credentials = New NetworkCredential("errorreports@mail.example", "<SMTP_PASSWORD>")
-            SmtpServer.Host = "smtp.gmail.com"
+            SmtpServer.Host = My.Settings.sMailHost
             SmtpServer.EnableSsl = True
             SmtpMail = New System.Net.Mail.MailMessage()
             Dim myform = New frm_email

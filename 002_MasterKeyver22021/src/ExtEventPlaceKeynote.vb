@@ -146,7 +146,7 @@ Public Class ExtEventPlaceKeynote
         End If
         SharedVars.timer_attempts = SharedVars.timer_attempts + 1
     End Sub
-    Public Function GetName() As String
+    Public Function GetName() As String Implements IExternalEventHandler.GetName
         GetName = Nothing
         Return GetName
     End Function

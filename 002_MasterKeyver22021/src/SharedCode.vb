@@ -282,7 +282,7 @@ Module SharedCode
 
         Try
 
-            Dim connPath As String = "C:\Program Files\Dortedex\Masterkey\" & revitVer
+            Dim connPath As String = My.Settings.sInstallFolder & revitVer
             Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
             ' Spaces become "*" so the temp path stays a single token in the space-separated
             ' argument string. getProjectListFromNextGen reverses this before reading the file.
@@ -689,6 +689,10 @@ Module SharedCode
         Return Nothing
     End Function
 
+    Public Function cDoc() As Document
+        Return get_cDoc()
+    End Function
+
     Public Function get_KN_CurrentDoc() As List(Of cl_kn_CurrentDoc)
         Dim result As New List(Of cl_kn_CurrentDoc)
         Dim ktable As KeynoteTable = KeynoteTable.GetKeynoteTable(formapp.ActiveUIDocument.Document)
@@ -982,6 +986,10 @@ Module SharedCode
         Return ""
     End Function
 
+    Public Function PersonModified(ByVal guid As String) As String
+        Return get_PersonModified(guid)
+    End Function
+
     Public Sub killSuppressProcess()
         For Each proc As Process In Process.GetProcesses()
             ' Any process whose name contains this text is killed; failures are ignored.
@@ -1146,7 +1154,7 @@ Module SharedCode
         ' until the URL answers.
         If internetConnectionDialogClicked Then
             Dim Status As Boolean = False
-            Dim Url As New System.Uri("http://online.keynote-service.example/")
+            Dim Url As New System.Uri(My.Settings.sConnectionProbeUrl)
 
             ' Create a new WebRequest object to the above URL
             Dim WebReq As System.Net.WebRequest = System.Net.WebRequest.Create(Url)
@@ -1231,7 +1239,7 @@ Module SharedCode
             ' generate arguments to run the nextgen connector with the following parameters
 
             ' make a temp location for storing the project file
-            Dim connPath As String = "C:\Program Files\Dortedex\Masterkey\" & revitVer
+            Dim connPath As String = My.Settings.sInstallFolder & revitVer
             Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
             Dim arg1 As String = tempFile.Replace(" ", "*")
 

@@ -723,7 +723,7 @@ line:
             Dim tempPath As String = Path.GetDirectoryName(docKNPathLoc).Replace(" ", "*")
             Dim Args As String = guid & " " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & tempPath
 
-            Dim connectorPath As String = "C:\Program Files\Dortedex\Masterkey\" & SharedVars.revitVer
+            Dim connectorPath As String = My.Settings.sInstallFolder & SharedVars.revitVer
 
             Dim startInfo As New ProcessStartInfo(connectorPath & "\SelneTix.exe", Args)
             startInfo.UseShellExecute = False

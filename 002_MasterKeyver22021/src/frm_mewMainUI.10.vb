@@ -518,4 +518,9 @@ Partial Public Class frm_mewMainUI
         reloadrevitKNTable()
     End Sub
 
+    ' Handler for nodes added in addKNOLD; the tree already selects a clicked node, so
+    ' nothing more is done here.
+    Private Sub kn_Click(sender As Object, e As EventArgs)
+    End Sub
+
 End Class

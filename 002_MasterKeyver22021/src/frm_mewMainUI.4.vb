@@ -54,7 +54,7 @@ Partial Public Class frm_mewMainUI
                     needToUpdort = True
                 End If
 
-                Dim exe As String = "C:\Program Files\Dortedex\Masterkey\" & SharedVars.revitVer
+                Dim exe As String = My.Settings.sInstallFolder & SharedVars.revitVer
                 Dim KN As String = Path.GetDirectoryName(SharedVars.docKNPathLoc)
                 Dim f As String
                 ' The directory goes to the connector as one space-separated argument, so its
@@ -251,7 +251,7 @@ Partial Public Class frm_mewMainUI
             Dim cDoc As Autodesk.Revit.DB.Document = SharedCode.get_cDoc()
             Dim tblKN As KeynoteTable = KeynoteTable.GetKeynoteTable(cDoc)
             Dim kEntrys As KeynoteEntries = tblKN.GetKeyBasedTreeEntries()
-            Dim kNDoc = (From kN As KeynoteEntry In kEntrys Where kN.KeynoteText = selecteditem.KeynoteKey Select kN)
+            Dim kNDoc = (From kN As KeynoteEntry In kEntrys Where kN.Key = selecteditem.KeynoteKey Select kN)
 
             ' There is no matching table entry: a deleted item is struck through and can be
             ' reinstated, and any other item is marked Out of Sync.

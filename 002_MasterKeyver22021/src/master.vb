@@ -49,7 +49,7 @@ Public Class ExtApp : Implements IExternalApplication
         Dim removeList As New List(Of String)
 
 
-        For Each Journalfile In jourDir.GetFiles
+        For Each Journalfile As FileInfo In jourDir.GetFiles
 
             'default file name is Journal_xyzxyzxyz.txt l8rs
             Dim fname As String = Path.GetFileName(Journalfile.FullName)

@@ -43,5 +43,29 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("smtp.gmail.com")>  _
+        Public Property sMailHost() As String
+            Get
+                Return CType(Me("sMailHost"),String)
+            End Get
+            Set
+                Me("sMailHost") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("587")>  _
+        Public Property iMailPort() As Integer
+            Get
+                Return CType(Me("iMailPort"),Integer)
+            End Get
+            Set
+                Me("iMailPort") = value
+            End Set
+        End Property
     End Class
 End Namespace

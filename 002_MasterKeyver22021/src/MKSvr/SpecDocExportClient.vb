@@ -1,0 +1,70 @@
+Option Strict On
+Option Explicit On
+
+
+Namespace MKSvr
+
+    ''' <summary>
+    ''' Client proxy of MKSvr.ISpecDocExport: each member forwards to the channel that ClientBase
+    ''' opens for the contract. The parameterless constructor uses the single endpoint configured
+    ''' for "MKSvr.ISpecDocExport" in the application config.
+    ''' </summary>
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
+    Public Class SpecDocExportClient
+        Inherits System.ServiceModel.ClientBase(Of MasterKeyver2_2021.MKSvr.ISpecDocExport)
+        Implements MasterKeyver2_2021.MKSvr.ISpecDocExport
+        
+        Public Sub New()
+            MyBase.New
+        End Sub
+        
+        Public Sub New(ByVal endpointConfigurationName As String)
+            MyBase.New(endpointConfigurationName)
+        End Sub
+        
+        Public Sub New(ByVal endpointConfigurationName As String, ByVal remoteAddress As String)
+            MyBase.New(endpointConfigurationName, remoteAddress)
+        End Sub
+        
+        Public Sub New(ByVal endpointConfigurationName As String, ByVal remoteAddress As System.ServiceModel.EndpointAddress)
+            MyBase.New(endpointConfigurationName, remoteAddress)
+        End Sub
+        
+        Public Sub New(ByVal binding As System.ServiceModel.Channels.Binding, ByVal remoteAddress As System.ServiceModel.EndpointAddress)
+            MyBase.New(binding, remoteAddress)
+        End Sub
+        
+        Public Function GetSpecDocList(ByVal Username As String, ByVal Password As String, ByVal SpecGUID As String, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String, ByVal UserStat_CADDesc As String, ByVal UserStat_OS As String) As System.Xml.Linq.XElement Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDocList
+            Return MyBase.Channel.GetSpecDocList(Username, Password, SpecGUID, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion, UserStat_CADDesc, UserStat_OS)
+        End Function
+        
+        Public Function GetSpecDocListAsync(ByVal Username As String, ByVal Password As String, ByVal SpecGUID As String, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String, ByVal UserStat_CADDesc As String, ByVal UserStat_OS As String) As System.Threading.Tasks.Task(Of System.Xml.Linq.XElement) Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDocListAsync
+            Return MyBase.Channel.GetSpecDocListAsync(Username, Password, SpecGUID, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion, UserStat_CADDesc, UserStat_OS)
+        End Function
+        
+        Public Function GetSpecDoc(ByVal Username As String, ByVal Password As String, ByVal VersionID As String, ByVal SpecGUID As String) As System.Xml.Linq.XElement Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDoc
+            Return MyBase.Channel.GetSpecDoc(Username, Password, VersionID, SpecGUID)
+        End Function
+        
+        Public Function GetSpecDocAsync(ByVal Username As String, ByVal Password As String, ByVal VersionID As String, ByVal SpecGUID As String) As System.Threading.Tasks.Task(Of System.Xml.Linq.XElement) Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDocAsync
+            Return MyBase.Channel.GetSpecDocAsync(Username, Password, VersionID, SpecGUID)
+        End Function
+        
+        Public Function GetSpecDoc2(ByVal Username As String, ByVal Password As String, ByVal SpecGUID As String, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String) As System.Xml.Linq.XElement Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDoc2
+            Return MyBase.Channel.GetSpecDoc2(Username, Password, SpecGUID, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion)
+        End Function
+        
+        Public Function GetSpecDoc2Async(ByVal Username As String, ByVal Password As String, ByVal SpecGUID As String, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String) As System.Threading.Tasks.Task(Of System.Xml.Linq.XElement) Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.GetSpecDoc2Async
+            Return MyBase.Channel.GetSpecDoc2Async(Username, Password, SpecGUID, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion)
+        End Function
+        
+        Public Function SynchKeynoteUp(ByVal Username As String, ByVal Password As String, ByVal ResponseTypeRequired As Integer, ByVal IsClauseKeynote As Boolean, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String, ByVal SpecGUID As String, ByVal WorkSectionGUID As String, ByVal ClauseGUID As String, ByVal KeynoteGUID As String, ByVal KeynoteID_Custom As String, ByVal KeynoteText As String, ByVal PeopleGUID_UpdatedBy As String, ByVal IsDeleted As Boolean, ByVal IsActive As Boolean) As System.Xml.Linq.XElement Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.SynchKeynoteUp
+            Return MyBase.Channel.SynchKeynoteUp(Username, Password, ResponseTypeRequired, IsClauseKeynote, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion, SpecGUID, WorkSectionGUID, ClauseGUID, KeynoteGUID, KeynoteID_Custom, KeynoteText, PeopleGUID_UpdatedBy, IsDeleted, IsActive)
+        End Function
+        
+        Public Function SynchKeynoteUpAsync(ByVal Username As String, ByVal Password As String, ByVal ResponseTypeRequired As Integer, ByVal IsClauseKeynote As Boolean, ByVal UserStat_MasterKeyBrand As String, ByVal UserStat_MasterKeyVersion As String, ByVal SpecGUID As String, ByVal WorkSectionGUID As String, ByVal ClauseGUID As String, ByVal KeynoteGUID As String, ByVal KeynoteID_Custom As String, ByVal KeynoteText As String, ByVal PeopleGUID_UpdatedBy As String, ByVal IsDeleted As Boolean, ByVal IsActive As Boolean) As System.Threading.Tasks.Task(Of System.Xml.Linq.XElement) Implements MasterKeyver2_2021.MKSvr.ISpecDocExport.SynchKeynoteUpAsync
+            Return MyBase.Channel.SynchKeynoteUpAsync(Username, Password, ResponseTypeRequired, IsClauseKeynote, UserStat_MasterKeyBrand, UserStat_MasterKeyVersion, SpecGUID, WorkSectionGUID, ClauseGUID, KeynoteGUID, KeynoteID_Custom, KeynoteText, PeopleGUID_UpdatedBy, IsDeleted, IsActive)
+        End Function
+    End Class
+End Namespace
