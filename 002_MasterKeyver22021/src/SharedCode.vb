@@ -1194,13 +1194,13 @@ Module SharedCode
                     f.ShowDialog()
                     internetConnectionAvaiable = False
                     internetConnectionDialogClicked = True
-                    IsConnectionAvailable()
+                    Return IsConnectionAvailable()
                 Else
                     Dim f As New frm_Internet2
                     f.ShowDialog()
                     internetConnectionAvaiable = False
                     internetConnectionDialogClicked = True
-                    IsConnectionAvailable()
+                    Return IsConnectionAvailable()
                 End If
 
 
