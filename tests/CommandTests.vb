@@ -101,6 +101,7 @@ Public Class CommandTests
     ' R2, cancel: what was typed is dropped.
     <Fact>
     Public Sub Settings_Cancel_LeavesThem()
+        Dim old As String = Settings().sUserName
         Settings().sUserName = "kept"
         Dim r As Result = RunSettings(
             Sub(f)
@@ -110,6 +111,7 @@ Public Class CommandTests
             End Sub)
         Assert.Equal(Result.Succeeded, r)
         Assert.Equal("kept", Settings().sUserName)
+        Settings().sUserName = old
     End Sub
 
     ' K1: with the session folder OnStartup makes, the fix writes the table's entries to tmpknFile.txt and loads the

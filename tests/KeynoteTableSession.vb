@@ -5,7 +5,8 @@ Imports MasterKeyver2_2021
 
 ' The add-in's start as ExtApp.OnStartup, ApplicationInitialized and DocumentOpened join it, without the
 ' WPF-bound parts: the updaters and the keynote server registered with the stand-in host, the instance
-' folder, and one open, active document. Dispose forgets all of it again.
+' folder, and one open, active document. Dispose forgets all of it again. The session is shared state:
+' the test classes using it are in one collection, so they never run side by side.
 Friend Class AddinSession
     Implements IDisposable
 

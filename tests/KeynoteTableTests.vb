@@ -4,6 +4,7 @@ Imports MasterKeyver2_2021
 
 ' S1 and E3: the model's keynote table fed from a downloaded specification through the add-in's
 ' external resource server, and read back by the current-keynotes external event.
+<Collection("AddinSession")>
 Public Class KeynoteTableTests
     Implements IDisposable
 

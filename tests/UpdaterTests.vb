@@ -7,6 +7,7 @@ Imports Autodesk.Revit.UI
 Imports MasterKeyver2_2021
 
 ' U1 and U2: the add-in's updaters, called by the stand-in host when a transaction commits.
+<Collection("AddinSession")>
 Public Class UpdaterTests
     Implements IDisposable
 

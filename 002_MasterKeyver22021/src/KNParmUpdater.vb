@@ -57,7 +57,7 @@ Public Class KNParmUpdater
                     ' This check runs even after the keynote branch. An id carrying both
                     ' parameters gets two writes, and the tag data lands last.
                     Dim eORG As Parameter = Nothing
-                    eORG = elukeynote.Parameter(BuiltInParameter.KEY_VALUE)
+                    eORG = elukeynote.Parameter(CType(-1140423, BuiltInParameter))
                     If eORG IsNot Nothing Then
                         ' Only user keynote tags are handled here. Unlike the element branch, a
                         ' failed write has no custom fallback.

@@ -47,7 +47,6 @@ Public Class SpecService
         Try
             While listener.IsListening
                 Dim ctx As HttpListenerContext = listener.GetContext()
-                Console.Error.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " got " & ctx.Request.HttpMethod & " " & ctx.Request.Headers("SOAPAction"))
                 ThreadPool.QueueUserWorkItem(Sub() Serve(ctx))
             End While
         Catch ex As Exception
@@ -88,14 +87,12 @@ Public Class SpecService
         End Try
         Try
             Dim bytes As Byte() = New UTF8Encoding(False).GetBytes(reply)
-            Threading.Thread.Sleep(50)
             ctx.Response.StatusCode = status
             ctx.Response.KeepAlive = False
             ctx.Response.ContentType = contentType
             ctx.Response.ContentLength64 = bytes.Length
             ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
             ctx.Response.OutputStream.Close()
-            Console.Error.WriteLine(DateTime.Now.ToString("HH:mm:ss.fff") & " sent " & status)
         Catch ex As Exception
         End Try
     End Sub
