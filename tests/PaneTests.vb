@@ -15,14 +15,16 @@ Imports Form = System.Windows.Forms.Form
 ' cannot run here (it creates ExtEvent, whose WPF fields do not load under Mono), so Show reports a
 ' TypeLoadException through Application.ThreadException and the pane is used without its Load.
 Public Class PaneTests
-    Implements IDisposable
+    Implements IDisposable, IClassFixture(Of SpecServiceFixture)
 
     Private Const SpecGuid As String = "7e3a9c41-5b2d-4f10-9c8e-2a61d0b4f001"
 
     Private ReadOnly host As New Form With {.Width = 420, .Height = 740}
     Private ReadOnly pane As frm_mewMainUI
+    Private ReadOnly service As SpecServiceFixture
 
-    Public Sub New()
+    Public Sub New(service As SpecServiceFixture)
+        Me.service = service
         ' The size frm_NewUIWPF's SizeChanged stores; the pane snaps to it.
         SharedVars.WPFWidth = 400 : SharedVars.WPFHeight = 700
         ' Offline, so expanding a node does not start the background server check (P22).
@@ -206,46 +208,28 @@ Public Class PaneTests
     End Sub
 
     ' The project list as the user's earlier step left it: getProjectListFromNextGen runs the real
-    ' connector (a copy under its own install folder, pointed at a free port) against the service
-    ' replacement, which holds one list row per specification.
-    Private Shared Sub LoadProjectList()
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Dim install As String = Path.Combine(Path.GetTempPath(), "mkpane-" & Guid.NewGuid.ToString("N"))
-        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
-        Directory.CreateDirectory(Path.Combine(install, "2021"))
-        For Each f In {"SelneTix.exe", "RevitAPI.dll"}
-            File.Copy(Path.Combine(bin, f), Path.Combine(install, "2021", f))
-        Next
-        File.WriteAllText(Path.Combine(install, "2021", "SelneTix.exe.config"),
-                          System.Text.RegularExpressions.Regex.Replace(File.ReadAllText(Path.Combine(bin, "SelneTix.exe.config")), "http://127\.0\.0\.1:\d+/", "http://127.0.0.1:" & port & "/"))
-        Dim specs As String = Path.Combine(install, "specs")
-        Directory.CreateDirectory(specs)
+    ' connector against the service replacement (SpecServiceFixture), whose data gets two more rows:
+    ' a second specification of Tower A and an archived project.
+    Private Sub LoadProjectList()
         Dim n As Integer = 0
-        For Each row In {"Tower A|Main Spec|Being Edited", "Tower A|Fitout Spec|Being Edited", "City Library|Interior Fitout|Completed", "Old Depot|Base Spec|Archived"}
+        For Each row In {"Tower A|Fitout Spec|Being Edited", "Old Depot|Base Spec|Archived"}
             Dim v = row.Split("|"c)
             n += 1
             Dim spec As New XElement("Spec", New XElement("SpecGUID", "pane-spec-" & n), New XElement("ProjectName", v(0)), New XElement("ProjectGUID", "p"),
                                      New XElement("SpecName", v(1)), New XElement("Status", v(2)), New XElement("Version", "1"), New XElement("DateUpdated", "2021-03-04T10:11:12+13:00"),
                                      New XElement("Owner", "x"), New XElement("PracticeGUID", "pr-1"), New XElement("PracticeName", "Acme Architects"))
-            Call New XElement("SpecDocument", spec).Save(Path.Combine(specs, "spec" & n & ".xml"))
+            Call New XElement("SpecDocument", spec).Save(Path.Combine(service.DataFolder, "pane_spec" & n & ".xml"))
         Next
         Dim s = Settings()
         Dim saved = New Object() {s("sUserName"), s("sPassword"), s("sInstallFolder"), SharedVars.revitVer}
-        Dim svc As SpecService = SpecService.Start(port, specs)
         Try
             SpecService.Subscribe("pane.tester")
             s("sUserName") = "pane.tester" : s("sPassword") = "pw"
-            s("sInstallFolder") = install & Path.DirectorySeparatorChar : SharedVars.revitVer = "2021"
+            s("sInstallFolder") = service.ConnectorFolder & Path.DirectorySeparatorChar : SharedVars.revitVer = ""
             SharedVars.RevitInstanceGUID = Guid.NewGuid.ToString
             Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID))
-            Dim dbg = SharedCode.getProjectListFromNextGen(False)
-            Console.WriteLine("DBG " & MasterKeyver2_2021.My.MySettings.Default.sUserName & "/" & MasterKeyver2_2021.My.MySettings.Default.sInstallFolder & " " & If(dbg Is Nothing, "nothing", dbg.Count.ToString) & " " & String.Join(",", Directory.GetFiles(Path.Combine(Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID))) & " td=" & If(TaskDialog.LastShown Is Nothing, "", TaskDialog.LastShown.MainContent & TaskDialog.LastShown.ExpandedContent))
-            Assert.Equal(4, dbg.Count)
+            Assert.Equal(4, SharedCode.getProjectListFromNextGen(False).Count)
         Finally
-            svc.Stop()
             s("sUserName") = saved(0) : s("sPassword") = saved(1) : s("sInstallFolder") = saved(2) : SharedVars.revitVer = saved(3)
         End Try
     End Sub

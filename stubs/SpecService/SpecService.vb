@@ -3,7 +3,8 @@
 ' "Test export") on 127.0.0.1, from specification documents kept as XML files in a data folder,
 ' and answers a plain GET / with 200 (the add-in's connection probe).
 ' Sign-in is a plain stand-in: user name and password are taken as given. The subscription check
-' stays in force: every account is "not subscribed" (OutcomeID 5) until a test calls Subscribe.
+' stays in force: the list reply says "not subscribed" (OutcomeID 5, no rows) for every account
+' until a test's own call to Subscribe marks it subscribed.
 Imports System.Net
 Imports System.Text
 Imports System.Threading
@@ -128,13 +129,13 @@ Public Class SpecService
                 End If
                 Return res
             Case "GetSpecDoc", "GetSpecDoc2"
-                Dim doc = FindDocument(p("SpecGUID"), isSubscribed)
+                Dim doc = FindDocument(p("SpecGUID"))
                 Return New XElement("SpecDataResponse", doc.Root.Element("SpecData"))
             Case "GetSpecDocLastUpdated"
-                Dim doc = FindDocument(p("SpecGUID"), isSubscribed)
+                Dim doc = FindDocument(p("SpecGUID"))
                 Return New XElement("SpecDocLastUpdated", New XElement("SpecGUID", p("SpecGUID")), doc.Root.Element("Spec").Element("DateUpdated"))
             Case "SynchKeynoteUp"
-                Dim doc = FindDocument(p("SpecGUID"), isSubscribed)
+                Dim doc = FindDocument(p("SpecGUID"))
                 Return SynchKeynoteUp(doc, user, p("IsClauseKeynote") = "true", p("WorkSectionGUID"), p("ClauseGUID"), p("KeynoteGUID"), p("KeynoteID_Custom"), p("KeynoteText"), p("PeopleGUID_UpdatedBy"), p("IsDeleted") = "true", p("IsActive") = "true")
         End Select
         Throw New InvalidOperationException("Unknown operation " & request.Name.LocalName)
@@ -149,8 +150,7 @@ Public Class SpecService
         Return docs
     End Function
 
-    Private Function FindDocument(specGuid As String, isSubscribed As Boolean) As XDocument
-        If Not isSubscribed Then Throw New UnauthorizedAccessException("Not Subscribed")
+    Private Function FindDocument(specGuid As String) As XDocument
         For Each f In Directory.GetFiles(dataFolder, "*.xml")
             Dim d = XDocument.Load(f, LoadOptions.SetBaseUri)
             If d.Root.Name = "SpecDocument" AndAlso d.Root.Element("Spec").Element("SpecGUID").Value = specGuid Then Return d
