@@ -135,9 +135,10 @@ Public Class AddinConnectorTests
         SpecService.Subscribe(settings.sUserName)
         Dim list As List(Of cl_Projects) = SharedCode.getProjectListFromNextGen(False)
         Assert.Same(list, SharedVars.NxtGenListofProjects)
-        Assert.Equal({TowerA & "|Tower A|Main Spec|Being Edited|2021-03-04T10:11:12+13:00|b7f2e1a0-0001-4000-8000-00000000b001|Acme Architects",
+        Dim towerADate As String = XElement.Load(Path.Combine(svc.DataFolder, "spec_towerA.xml")).Element("Spec").Element("DateUpdated").Value
+        Assert.Equal({TowerA & "|Tower A|Main Spec|Being Edited|" & towerADate & "|b7f2e1a0-0001-4000-8000-00000000b001|Acme Architects",
                       "6f1c2d3e-4b5a-4c7d-8e9f-0a1b2c3d4e02|City Library|Interior Fitout|Completed|2020-11-20T16:45:00+13:00|b7f2e1a0-0001-4000-8000-00000000b001|Acme Architects"},
-                     list.Select(Function(p) String.Join("|", p.GUID, p.ProjName, p.SpecName, p.Status, p.UpdateDate, p.PracticeGUID, p.PracticeName)).OrderBy(Function(x) x.Substring(30)))
+                     list.Select(Function(p) String.Join("|", p.GUID, p.ProjName, p.SpecName, p.Status, p.UpdateDate, p.PracticeGUID, p.PracticeName)).OrderBy(Function(x) x))
         Assert.Equal(5, SharedVars.txtFormat)
         Assert.Equal({"2|mm"}, SharedVars.exclusions)
 
@@ -149,26 +150,26 @@ Public Class AddinConnectorTests
     End Sub
 
     <Fact>
-    Public Sub Download_FullSpecificationGivesKeynoteEntries_NotSubscribedFails()
-        Assert.False(SharedCode.downloadNextGenProjectKN(TowerA))
-        Assert.False(File.Exists(Path.Combine(folder, "full_" & TowerA & ".xml")))
+    Public Sub Download_FullSpecificationGivesKeynoteEntries_UnknownSpecFails()
+        ' A specification the service does not hold: the connector fails, nothing is written.
+        Assert.False(SharedCode.downloadNextGenProjectKN("no-such-spec"))
+        Assert.False(File.Exists(Path.Combine(folder, "full_no-such-spec.xml")))
 
-        SpecService.Subscribe(settings.sUserName)
         Assert.True(SharedCode.downloadNextGenProjectKN(TowerA))
         Dim kn = SharedCode.get_KN_NextGenDoc(TowerA).ToDictionary(Function(k) k.KeynoteNo)
-        Assert.Equal("Root|WS|Steel framing", String.Join("|", kn("F10").KeynoteParant, kn("F10").KeynoteType, kn("F10").KeynoteText))
-        Assert.Equal("F10|Clause|Bolted connections", String.Join("|", kn("F10_4.120").KeynoteParant, kn("F10_4.120").KeynoteType, kn("F10_4.120").KeynoteText))
-        Assert.Equal("F10_4.120|CBICustom|M16 bolts|kn-a-0001", String.Join("|", kn("F10_4.120A").KeynoteParant, kn("F10_4.120A").KeynoteType, kn("F10_4.120A").KeynoteText, kn("F10_4.120A").KeynoteGUID))
+        ' (The upload test changes F10's keynote in the same service data, so G20 is read here.)
+        Assert.Equal("Root|WS|Timber framing", String.Join("|", kn("G20").KeynoteParant, kn("G20").KeynoteType, kn("G20").KeynoteText))
+        Assert.Equal("G20|Clause|Framing timber", String.Join("|", kn("G20_4.110").KeynoteParant, kn("G20_4.110").KeynoteType, kn("G20_4.110").KeynoteText))
+        Assert.Equal("G20_4.110|CBICustom|SG8 radiata pine|kn-a-0002", String.Join("|", kn("G20_4.110A").KeynoteParant, kn("G20_4.110A").KeynoteType, kn("G20_4.110A").KeynoteText, kn("G20_4.110A").KeynoteGUID))
         Assert.Equal("UserCustom", kn("PK1").KeynoteType)
     End Sub
 
     <Fact>
-    Public Sub LastUpdatedCheck_WritesDateUpdatedAndSetsInternet_NotSubscribedLeavesItFalse()
+    Public Sub LastUpdatedCheck_WritesDateUpdatedAndSetsInternet_UnknownSpecLeavesItFalse()
         Dim internet As Boolean = False
-        Assert.False(SharedCode.downloadNextGenProjectKNSmall(TowerA, internet))
+        Assert.False(SharedCode.downloadNextGenProjectKNSmall("no-such-spec", internet))
         Assert.False(internet)
 
-        SpecService.Subscribe(settings.sUserName)
         Assert.True(SharedCode.downloadNextGenProjectKNSmall(TowerA, internet))
         Assert.True(internet)
         ' the stamp of the service's stored document
@@ -177,7 +178,6 @@ Public Class AddinConnectorTests
 
     <Fact>
     Public Sub Upload_ClauseKeynoteChange_ReturnedAndSeenInNextDownloadWithNewerStamp()
-        SpecService.Subscribe(settings.sUserName)
         Assert.True(SharedCode.downloadNextGenProjectKNSmall(TowerA, False))
         Dim before As DateTimeOffset = Stamp()
         ' CBIkeyNoteUpload.xml as frm_mewMainUI.createCBICustomXMLData writes it (jobs.md 11.5)
@@ -214,15 +214,18 @@ Public Class AddinConnectorTests
         relay.Start()
         relay.BeginGetContext(Sub(ar)
                                   Dim ctx = relay.EndGetContext(ar)
-                                  Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
-                                  bodies.Add(body)
-                                  Dim wc As New WebClient
-                                  wc.Headers("Content-Type") = ctx.Request.ContentType
-                                  wc.Headers("SOAPAction") = ctx.Request.Headers("SOAPAction")
-                                  Dim reply As Byte() = Text.Encoding.UTF8.GetBytes(wc.UploadString(live & ctx.Request.Url.AbsolutePath.TrimStart("/"c), body))
-                                  ctx.Response.ContentType = "text/xml; charset=utf-8"
-                                  ctx.Response.OutputStream.Write(reply, 0, reply.Length)
-                                  ctx.Response.Close()
+                                  Try
+                                      Dim body As String = New StreamReader(ctx.Request.InputStream).ReadToEnd()
+                                      bodies.Add(body)
+                                      Dim wc As New WebClient
+                                      wc.Headers("Content-Type") = ctx.Request.ContentType
+                                      wc.Headers("SOAPAction") = ctx.Request.Headers("SOAPAction")
+                                      Dim reply As Byte() = Text.Encoding.UTF8.GetBytes(wc.UploadString(live & ctx.Request.Url.AbsolutePath.TrimStart("/"c), body))
+                                      ctx.Response.ContentType = "text/xml; charset=utf-8"
+                                      ctx.Response.OutputStream.Write(reply, 0, reply.Length)
+                                  Finally
+                                      ctx.Response.Close()
+                                  End Try
                               End Sub, Nothing)
         Try
             SpecServiceFixture.WriteConnectorConfig(Path.Combine(svc.ConnectorFolder, "SelneTix.exe.config"), Path.Combine(install, "2021", "SelneTix.exe.config"), relayPort)

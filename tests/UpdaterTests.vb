@@ -90,8 +90,8 @@ Public Class UpdaterTests
             SharedVars.SharedDroppedNode = New DevComponents.AdvTree.Node With {.Tag = dropped}
             Dim tag1 As Element = NewKeynoteTag("Tag 1")
             Commit(Sub() s.Doc.AddElement(tag1))
-            Console.WriteLine("DBG " & SharedVars.ErrorCode & " " & SharedVars.Registered & " " & String.Join(",", Directory.GetFiles(s.Folder)) & " " & settings.sInstallFolder & SharedVars.revitVer)
 
+            Assert.Equal(subscribed, SharedVars.Registered)
             If subscribed Then
                 Assert.Null(TaskDialog.LastShown)
             Else

@@ -287,8 +287,9 @@ Module SharedCode
             ' Spaces become "*" so the temp path stays a single token in the space-separated
             ' argument string. getProjectListFromNextGen reverses this before reading the file.
             ' User name and password are sent as separate tokens too, so neither may contain a
-            ' space.
-            Dim arg1 As String = tempFile.Replace(" ", "*")
+            ' space. Backslashes become "/" (a path separator for both systems): Mono's process
+            ' start reads a backslash in the argument string as an escape and drops it.
+            Dim arg1 As String = tempFile.Replace(" ", "*").Replace("\", "/")
 
             Dim arg As String = "Doc " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & arg1
 
@@ -1027,7 +1028,7 @@ Module SharedCode
 
             ' make a temp location for storing the project file
             Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
-            Dim arg1 As String = tempFile.Replace(" ", "*")
+            Dim arg1 As String = tempFile.Replace(" ", "*").Replace("\", "/")
 
 
             ' arg for project Pull
@@ -1066,7 +1067,7 @@ Module SharedCode
 
     Public Function uploadloadCBIKNInfo() As Boolean
         Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
-        Dim arg1 As String = tempFile.Replace(" ", "*")
+        Dim arg1 As String = tempFile.Replace(" ", "*").Replace("\", "/")
 
         ' There is no exception handling here, so a failure to start the connector propagates to
         ' the caller.
@@ -1100,7 +1101,7 @@ Module SharedCode
 
         ' make a temp location for storing the project file
         Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
-        Dim arg1 As String = tempFile.Replace(" ", "*")
+        Dim arg1 As String = tempFile.Replace(" ", "*").Replace("\", "/")
 
 
         ' arg for project Pull
@@ -1241,7 +1242,7 @@ Module SharedCode
             ' make a temp location for storing the project file
             Dim connPath As String = My.Settings.sInstallFolder & revitVer
             Dim tempFile As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID
-            Dim arg1 As String = tempFile.Replace(" ", "*")
+            Dim arg1 As String = tempFile.Replace(" ", "*").Replace("\", "/")
 
             Dim arg As String = "Doc " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & arg1
 
