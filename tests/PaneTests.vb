@@ -52,6 +52,7 @@ Public Class PaneTests
         SharedVars.kn_NextGenDoc = New List(Of cl_kn_NextGenDoc)
         SharedVars.formdoc = Nothing
         SharedVars.formapp = Nothing
+        SharedVars.wasReloadSucessfull = True
         UIApplication.ResetSession()
     End Sub
 
@@ -65,7 +66,7 @@ Public Class PaneTests
     End Sub
 
     Private Shared Function DataFile(name As String) As String
-        Return Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data", name))
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)
     End Function
 
     Private Shared Function Settings() As ApplicationSettingsBase
@@ -95,17 +96,21 @@ Public Class PaneTests
         Return True
     End Function
 
-    ' Runs click on this thread and answers the MessageBox it opens with OK; returns its text.
+    ' Runs click on this thread, closes the MessageBox it opens and returns its text (Mono's
+    ' MessageBoxForm keeps it in msgbox_text).
     Private Shared Function AnswerMessageBox(click As Action) As String
         Dim text As String = Nothing
         Dim tm As New System.Windows.Forms.Timer With {.Interval = 100}
         AddHandler tm.Tick,
             Sub()
-                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType.Name = "MessageBoxForm")
+                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Modal)
                 If box Is Nothing Then Exit Sub
                 tm.Stop()
-                text = CStr(box.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
-                box.Controls.OfType(Of Button)().First().PerformClick()
+                Try
+                    text = CStr(box.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+                Finally
+                    box.Close()
+                End Try
             End Sub
         tm.Start()
         click()
@@ -140,8 +145,7 @@ Public Class PaneTests
         UIApplication.SetActiveDocument(doc)
         SharedVars.formapp = New UIApplication(New Autodesk.Revit.ApplicationServices.Application())
         SharedVars.wasReloadSucessfull = False
-        pane.AdvTree_KNTree.Nodes.Clear()
-        ClickTab("SuperTabItem2")
+        pane.MaskedTextBoxAdv1.ButtonClear.PerformClick()
         Dim f20 As Node = Root("F20")
         info = pane.SuperTooltip1.GetSuperTooltip(CType(f20.Tag, cl_kn_NextGenDoc).superToolTipProv)
         Assert.EndsWith("   Status: Out of Sync", info.FooterText)
