@@ -12,9 +12,10 @@ Public Class MailTests
     ' (their texts go to boxes). Returns the stored messages.
     Private Shared Function ReportByMail(typedName As String, typedAddress As String, boxes As List(Of String)) As String()
         Dim folder = Path.Combine(Path.GetTempPath(), "mailtests-" & Guid.NewGuid().ToString("N"))
-        Dim settings = AddIn.GetType("MasterKeyver2_2021.My.MySettings").GetProperty("Default").GetValue(Nothing)
-        settings.GetType().GetProperty("sMailHost").SetValue(settings, "127.0.0.1")
-        settings.GetType().GetProperty("iMailPort").SetValue(settings, MailServer.SmtpServer.Start(0, folder))
+        Dim settings = MasterKeyver2_2021.My.MySettings.Default
+        Dim oldHost = settings.sMailHost, oldPort = settings.iMailPort
+        settings.sMailHost = "127.0.0.1"
+        settings.iMailPort = MailServer.SmtpServer.Start(0, folder)
         Dim exe = Path.Combine(Path.GetDirectoryName(AddIn.Location), "SelneTix.exe")
         If File.Exists(exe) Then File.Move(exe, exe & ".aside")
         TaskDialog.TestAnswers.Enqueue(TaskDialogResult.CommandLink1)
@@ -43,6 +44,7 @@ Public Class MailTests
             TaskDialog.TestAnswers.Clear()
             If File.Exists(exe & ".aside") Then File.Move(exe & ".aside", exe)
             MailServer.SmtpServer.Stop()
+            settings.sMailHost = oldHost : settings.iMailPort = oldPort
         End Try
         Dim mails = Directory.GetFiles(folder, "*.eml").Select(Function(f) File.ReadAllText(f).Replace(vbCrLf, vbLf)).ToArray()
         Directory.Delete(folder, True)
