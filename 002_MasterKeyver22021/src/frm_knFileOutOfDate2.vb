@@ -1,20 +1,12 @@
 ''' <summary>
-''' Balloon telling the user that the project's own (non-Dortedex) keynote file has changed and must be reloaded.
-''' Closing it clears the pending-notification flags and takes the keynote file's current time,
-''' so the next change shows the balloon again.
+''' Balloon telling the user that the project's own (non-Dortedex) keynote file has changed and must be reloaded:
+''' frm_knFileOutOfDate with its own text, closing the same way.
 ''' </summary>
 Public Class frm_knFileOutOfDate2
+    Inherits frm_knFileOutOfDate
 
-    Private Sub btn_Close_Click(sender As Object, e As EventArgs) Handles btn_Close.Click
-        Me.Close()
+    Public Sub New()
+        Me.Label2.Text = "Your keynote file has been modified outside Revit and needs to be reloaded. Open Revit's Keynoting Settings and click the Reload button."
+        Me.Name = "frm_knFileOutOfDate2"
     End Sub
-
-    Private Sub frm_knFileOutOfDate2_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
-        SharedVars.notificationDiaShowing = False
-        SharedVars.KNFileOutOfDate = False
-        If SharedVars.docKNPathLoc <> "" Then
-            SharedVars.docKNTime = IO.File.GetLastWriteTime(SharedVars.docKNPathLoc).ToLongTimeString
-        End If
-    End Sub
-
 End Class
