@@ -7,6 +7,13 @@ Imports MasterKeyver2_2021
 ' The add-in's commands run as the host runs them (IExternalCommand.Execute with the open document), behind the
 ' WPF-bound start: each test sets the state ExtApp.OnStartup sets. Dialogs are answered by the test.
 Public Class CommandTests
+    Implements IClassFixture(Of SpecServiceFixture)
+
+    Private ReadOnly service As SpecServiceFixture
+
+    Public Sub New(service As SpecServiceFixture)
+        Me.service = service
+    End Sub
 
     ' Runs run() on an STA thread; every form that opens is handed once to answer (a message box is closed), and a
     ' form still open 10 s later is closed. seen gets the title of each form.
@@ -168,24 +175,46 @@ Public Class CommandTests
         End Sub
     End Class
 
-    ' R1: the "MasterKey" button hides the pane OnStartup registered, and shows it again.
+    ' R1: the "MasterKey" button acts on the pane OnStartup registered only for a registered account. One the
+    ' service does not subscribe is checked again (the real connector), gets the failed-login dialog and the pane
+    ' stays as it was; subscribed by the test, the next click shows the pane, and the one after hides it.
     <Fact>
-    Public Sub ExtCmdShow_TogglesRegisteredPane()
+    Public Sub ExtCmdShow_TogglesRegisteredPane_OnlyForRegisteredAccount()
         Dim data As ExternalCommandData = CommandData(SampleModel())
         SharedVars.docPaneID = New DockablePaneId(New Guid(SharedVars.SharedGUID))
         Dim uiCtrl As New UIControlledApplication(New Autodesk.Revit.ApplicationServices.ControlledApplication())
         uiCtrl.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", New TestPaneProvider)
         Dim pane As DockablePane = uiCtrl.GetDockablePane(SharedVars.docPaneID)
-        Assert.Equal(Result.Succeeded, New ExtCmd_Show().Execute(data, "", New ElementSet))
-        Assert.False(pane.IsShown())
-        Assert.Equal(Result.Succeeded, New ExtCmd_Show().Execute(data, "", New ElementSet))
-        Assert.True(pane.IsShown())
+        pane.Hide()
+        Dim saved As New List(Of Object) From {Settings().sUserName, Settings().sPassword, Settings().sInstallFolder, SharedVars.revitVer}
+        Try
+            Settings().sUserName = "mk" & Guid.NewGuid().ToString("N").Substring(0, 10) : Settings().sPassword = "secret"
+            Settings().sInstallFolder = service.ConnectorFolder & Path.DirectorySeparatorChar : SharedVars.revitVer = ""
+            SharedVars.RevitInstanceGUID = Guid.NewGuid().ToString()
+            Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID))
+            SharedVars.Registered = False
+            TaskDialog.LastShown = Nothing
+            TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok)
+            Assert.Equal(Result.Cancelled, New ExtCmd_Show().Execute(data, "", New ElementSet))
+            Assert.Equal("Failed Login", TaskDialog.LastShown.Title)
+            Assert.False(pane.IsShown())
+
+            SpecService.Subscribe(Settings().sUserName)
+            Assert.Equal(Result.Succeeded, New ExtCmd_Show().Execute(data, "", New ElementSet))
+            Assert.True(pane.IsShown())
+            Assert.Equal(Result.Succeeded, New ExtCmd_Show().Execute(data, "", New ElementSet))
+            Assert.False(pane.IsShown())
+        Finally
+            Settings().sUserName = saved(0) : Settings().sPassword = saved(1) : Settings().sInstallFolder = saved(2) : SharedVars.revitVer = saved(3)
+            TaskDialog.TestAnswers.Clear()
+        End Try
     End Sub
 
     ' R1, no pane registered (as under Mono, where OnStartup cannot run): the command's own failure path.
     <Fact>
     Public Sub ExtCmdShow_UnregisteredPane_Cancelled()
         Dim data As ExternalCommandData = CommandData(SampleModel())
+        SharedVars.Registered = True
         SharedVars.docPaneID = New DockablePaneId(New Guid(SharedVars.SharedGUID))
         Assert.Equal(Result.Cancelled, New ExtCmd_Show().Execute(data, "", New ElementSet))
     End Sub

@@ -42,6 +42,7 @@ Public Class KeynoteTableTests
         Dim results As New KeyBasedTreeEntriesLoadResults
         Dim ref As ExternalResourceReference = LoadFromServer("1", results)
 
+        Assert.Equal("MasterKey ver 2://Tower A - Main Spec.txt", ref.InSessionPath)
         Assert.Empty(results.GetFailureMessages())
         Assert.Equal(Expected, TableEntries())
         Assert.Equal(ResourceVersionStatus.Current, SharedVars.mkServer.GetResourceVersionStatus(ref))
@@ -63,6 +64,11 @@ Public Class KeynoteTableTests
         Assert.Equal(Expected, TableEntries())
         Assert.Equal("2", SharedCode.getDBIDfromProject(s.Doc))
         Assert.Throws(Of ArgumentOutOfRangeException)(Sub() KeynotesDatabase.LoadKeynoteEntries("0", New KeyBasedTreeEntriesLoadContent))
+
+        ' The host's rule that the server's LoadResource keeps: entries added but not built cannot be marked loaded.
+        Dim unbuilt As New KeyBasedTreeEntriesLoadContent
+        KeynotesDatabase.LoadKeynoteEntries("1", unbuilt)
+        Assert.Throws(Of Autodesk.Revit.Exceptions.InvalidOperationException)(Sub() unbuilt.LoadStatus = ExternalResourceLoadStatus.Success)
     End Sub
 
     <Fact>

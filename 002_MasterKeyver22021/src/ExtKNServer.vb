@@ -25,6 +25,35 @@ Public Class ExtKNServer
         Return "MasterKey ver 2"
     End Function
 
+    Public Function GetDescription() As String Implements IExternalServer.GetDescription
+        Return GetName() & " keynote table server"
+    End Function
+
+    ' The vendor of the manifest and the schemas.
+    Public Function GetVendorId() As String Implements IExternalServer.GetVendorId
+        Return "CALRATO"
+    End Function
+
+    Public Function GetInformationLink() As String Implements IExternalServer.GetInformationLink
+        Return ""
+    End Function
+
+    Public Function GetShortName() As String Implements IExternalResourceServer.GetShortName
+        Return GetName()
+    End Function
+
+    Public Function GetIconPath() As String Implements IExternalResourceServer.GetIconPath
+        Return ""
+    End Function
+
+    ' The resource's own path ("<ProjName> - <SpecName>.txt"); the host puts "MasterKey ver 2://" before it.
+    Public Function GetInSessionPath(ByVal err As ExternalResourceReference, ByVal savedPath As String) As String Implements IExternalResourceServer.GetInSessionPath
+        Return savedPath
+    End Function
+
+    Public Sub GetTypeSpecificServerOperations(ByVal extensions As ExternalResourceServerExtensions) Implements IExternalResourceServer.GetTypeSpecificServerOperations
+    End Sub
+
     Public Function SupportsExternalResourceType(ByVal resourceType As ExternalResourceType) As Boolean Implements IExternalResourceServer.SupportsExternalResourceType
         Return resourceType = ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable
     End Function
@@ -55,7 +84,9 @@ Public Class ExtKNServer
     Public Sub LoadResource(ByVal loadRequestId As Guid, ByVal resourceType As ExternalResourceType, ByVal resourceReference As ExternalResourceReference, ByVal loadContext As ExternalResourceLoadContext, ByVal loadContent As ExternalResourceLoadContent) Implements IExternalResourceServer.LoadResource
         Try
             Dim kdrlc As KeyBasedTreeEntriesLoadContent = CType(loadContent, KeyBasedTreeEntriesLoadContent)
+            kdrlc.Reset()
             KeynotesDatabase.LoadKeynoteEntries(resourceReference.GetReferenceInformation()("DBKey"), kdrlc)
+            kdrlc.BuildEntries()
             loadContent.LoadStatus = ExternalResourceLoadStatus.Success
         Catch ex As Exception
             Logger("ExtKNServer.LoadResource failed => " & ex.Message)

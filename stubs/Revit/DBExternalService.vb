@@ -29,6 +29,9 @@ Namespace Autodesk.Revit.DB.ExternalService
         Function GetServerId() As Guid
         Function GetServiceId() As ExternalServiceId
         Function GetName() As String
+        Function GetDescription() As String
+        Function GetVendorId() As String
+        Function GetInformationLink() As String
     End Interface
 
     Public Class ExternalService

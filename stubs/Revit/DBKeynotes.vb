@@ -85,23 +85,56 @@ Namespace Autodesk.Revit.DB
         ResourceAlreadyCurrent = 3
     End Enum
 
-    ''' <summary>What a server's LoadResource fills; LoadStatus tells the host whether it succeeded.</summary>
+    ''' <summary>
+    ''' What a server's LoadResource fills; LoadStatus tells the host whether it succeeded. Success may be
+    ''' set only on content that is ready (key-based entries: built).
+    ''' </summary>
     Public Class ExternalResourceLoadContent
-        Public Property LoadStatus As ExternalResourceLoadStatus = ExternalResourceLoadStatus.Uninitialized
+        Private mStatus As ExternalResourceLoadStatus = ExternalResourceLoadStatus.Uninitialized
+
+        Public Property LoadStatus As ExternalResourceLoadStatus
+            Get
+                Return mStatus
+            End Get
+            Set(value As ExternalResourceLoadStatus)
+                If value = ExternalResourceLoadStatus.Success AndAlso Not IsReady() Then Throw New Exceptions.InvalidOperationException("The load content is not ready: its entries have not been built.")
+                mStatus = value
+            End Set
+        End Property
+
+        Friend Overridable Function IsReady() As Boolean
+            Return True
+        End Function
     End Class
 
     Public Class ExternalResourceLoadContext
     End Class
 
+    ''' <summary>Added entries reach the table only through BuildEntries; Reset clears both.</summary>
     Public Class KeyBasedTreeEntriesLoadContent
         Inherits ExternalResourceLoadContent
-        Friend ReadOnly Entries As New List(Of KeynoteEntry)
+        Private ReadOnly mAdded As New List(Of KeynoteEntry)
+        Friend Entries As List(Of KeynoteEntry)
+
+        Public Sub Reset()
+            mAdded.Clear()
+            Entries = Nothing
+        End Sub
 
         Public Function AddEntry(entry As KeyBasedTreeEntry) As Boolean
             Dim k As KeynoteEntry = TryCast(entry, KeynoteEntry)
             If k Is Nothing Then k = New KeynoteEntry(entry.Key, entry.ParentKey, "")
-            Entries.Add(k)
+            mAdded.Add(k)
+            Entries = Nothing
             Return True
+        End Function
+
+        Public Sub BuildEntries()
+            Entries = mAdded.ToList
+        End Sub
+
+        Friend Overrides Function IsReady() As Boolean
+            Return Entries IsNot Nothing
         End Function
     End Class
 
@@ -157,7 +190,7 @@ Namespace Autodesk.Revit.DB
                     Else
                         Dim content As New KeyBasedTreeEntriesLoadContent
                         server.LoadResource(Guid.NewGuid, ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable, resourceReference, New ExternalResourceLoadContext, content)
-                        If content.LoadStatus = ExternalResourceLoadStatus.Failure Then
+                        If content.LoadStatus <> ExternalResourceLoadStatus.Success Then
                             reason = "The external resource server failed to load the resource."
                         Else
                             entries = content.Entries
@@ -255,16 +288,13 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class ExternalResourceMatchOptions
-        Friend ReadOnly ResourceType As ExternalResourceType
         Public Sub New(resourceType As ExternalResourceType)
-            Me.ResourceType = resourceType
         End Sub
     End Class
 
     ''' <summary>The resources a server offers in one folder; a server's SetupBrowserData fills it.</summary>
     Public Class ExternalResourceBrowserData
         Private ReadOnly mServerId As Guid
-        Private ReadOnly mOptions As ExternalResourceMatchOptions
         Private ReadOnly mResources As New List(Of ExternalResourceReference)
 
         Public ReadOnly Property FolderPath As String
@@ -272,19 +302,17 @@ Namespace Autodesk.Revit.DB
         Public Sub New(document As Document, serverId As Guid, folderPath As String, options As ExternalResourceMatchOptions)
             mServerId = serverId
             Me.FolderPath = folderPath
-            mOptions = options
         End Sub
 
-        Public Function GetMatchOptions() As ExternalResourceMatchOptions
-            Return mOptions
-        End Function
-
-        ''' <summary>Adds a resource; its in-session path is "server name:/folder/name".</summary>
+        ''' <summary>
+        ''' Adds a resource; its in-session path is "server name://" followed by what the server's
+        ''' GetInSessionPath makes of its saved path "folder/name" (the folder without its leading "/").
+        ''' </summary>
         Public Sub AddResource(resourceName As String, resourceVersion As String, referenceInformation As IDictionary(Of String, String))
-            Dim server As ExternalService.IExternalServer = ExternalService.ExternalServiceRegistry.GetService(ExternalService.ExternalServices.BuiltInExternalServices.ExternalResourceService).GetServer(mServerId)
-            Dim serverName As String = If(server Is Nothing, mServerId.ToString, server.GetName())
-            Dim folder As String = If(FolderPath.EndsWith("/"), FolderPath, FolderPath & "/")
-            mResources.Add(New ExternalResourceReference(mServerId, referenceInformation, resourceVersion, serverName & ":/" & folder & resourceName))
+            Dim server As IExternalResourceServer = TryCast(ExternalService.ExternalServiceRegistry.GetService(ExternalService.ExternalServices.BuiltInExternalServices.ExternalResourceService).GetServer(mServerId), IExternalResourceServer)
+            Dim savedPath As String = If(FolderPath.EndsWith("/"), FolderPath, FolderPath & "/").TrimStart("/"c) & resourceName
+            If server IsNot Nothing Then savedPath = server.GetInSessionPath(New ExternalResourceReference(mServerId, referenceInformation, resourceVersion, savedPath), savedPath)
+            mResources.Add(New ExternalResourceReference(mServerId, referenceInformation, resourceVersion, If(server Is Nothing, mServerId.ToString, server.GetName()) & "://" & savedPath))
         End Sub
 
         Public Function GetResources() As IList(Of ExternalResourceReference)
@@ -307,6 +335,14 @@ Namespace Autodesk.Revit.DB
         Sub LoadResource(loadRequestId As Guid, resourceType As ExternalResourceType, resourceReference As ExternalResourceReference, loadContext As ExternalResourceLoadContext, loadContent As ExternalResourceLoadContent)
         Function GetResourceVersionStatus(extRef As ExternalResourceReference) As ResourceVersionStatus
         Function AreSameResources(reference1 As IDictionary(Of String, String), reference2 As IDictionary(Of String, String)) As Boolean
+        Function GetIconPath() As String
+        Function GetInSessionPath(err As ExternalResourceReference, savedPath As String) As String
+        Function GetShortName() As String
+        Sub GetTypeSpecificServerOperations(extensions As ExternalResourceServerExtensions)
     End Interface
+
+    ''' <summary>Type-specific operations a resource server may add (none are used here).</summary>
+    Public Class ExternalResourceServerExtensions
+    End Class
 
 End Namespace
