@@ -155,7 +155,8 @@ Public Class CommandTests
         End Try
     End Sub
 
-    ' K1, warning cancelled: nothing is written and the table keeps its keynote file.
+    ' K1, warning cancelled with "don't show this again" ticked: nothing is written, the table keeps its keynote
+    ' file and the warning stays on.
     <Fact>
     Public Sub FamilyFix_WarningCancelled_ChangesNothing()
         SharedVars.RevitInstanceGUID = Guid.NewGuid().ToString()
@@ -163,7 +164,10 @@ Public Class CommandTests
         Settings().bFamFiXwarningForm = True
         Dim doc As Document = SampleModel()
         WithForms(Function() New FamilyFixCommand().Execute(CommandData(doc), "", New ElementSet),
-                  Sub(f) CType(Ctl(f, "btn_Cancel"), Button).PerformClick())
+                  Sub(f)
+                      CType(Ctl(f, "chk_DontShow"), CheckBox).Checked = True
+                      CType(Ctl(f, "btn_Cancel"), Button).PerformClick()
+                  End Sub)
         Assert.False(SharedVars.disabledFix)
         Assert.True(Settings().bFamFiXwarningForm)
         Assert.EndsWith("sample_keynotes.txt", KeynoteTable.GetKeynoteTable(doc).GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable).InSessionPath)

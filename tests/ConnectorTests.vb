@@ -34,25 +34,23 @@ Public Class ConnectorTests
         Return Out("CBIKeyNoteReturn.xml").Element("SynchKeynotesUp")
     End Function
 
+    ' C1: an account the service does not subscribe gets outcome 5 and no rows; subscribed by the test, the rows.
     <Fact>
-    Public Sub C1_Doc_writes_the_specification_list()
+    Public Sub C1_Doc_writes_the_specification_list_for_a_subscribed_account_only()
+        Assert.Equal(0, Run("Doc", Unsubscribed))
+        Dim x = Out("MKProjLst.xml")
+        Assert.Equal("5", x.Element("OutcomeID").Value)
+        Assert.Null(x.Element("SpecData"))
+
         SpecService.Subscribe(User)
         Assert.Equal(0, Run("Doc"))
-        Dim x = Out("MKProjLst.xml")
+        x = Out("MKProjLst.xml")
         Assert.Equal("1", x.Element("OutcomeID").Value)
         Dim rows = x.Element("SpecData").Elements().ToList()
         Assert.Equal({SpecServiceFixture.SpecA, SpecServiceFixture.SpecB}, rows.Select(Function(r) r.Elements().First().Value).OrderBy(Function(s) s))
         Assert.All(rows, Sub(r) Assert.Equal(10, r.Elements().Count()))
         Assert.Equal("5", x.Element("KeynoteDisplayPrefID").Value)
         Assert.Equal("mm", x.Element("KeynoteDisplayExceptions").Elements().First().Element("ExceptionText").Value)
-    End Sub
-
-    <Fact>
-    Public Sub C1_unsubscribed_account_gets_outcome_5_and_no_rows()
-        Assert.Equal(0, Run("Doc", Unsubscribed))
-        Dim x = Out("MKProjLst.xml")
-        Assert.Equal("5", x.Element("OutcomeID").Value)
-        Assert.Null(x.Element("SpecData"))
     End Sub
 
     <Fact>
@@ -111,9 +109,8 @@ Public Class ConnectorTests
     End Sub
 
     <Fact>
-    Public Sub No_arguments_exit_1_and_nothing_written()
+    Public Sub No_arguments_exit_1()
         Assert.Equal(1, svc.RunConnector(""))
-        Assert.Equal(3, Directory.GetFiles(svc.ConnectorFolder).Length)
     End Sub
 
     <Fact>

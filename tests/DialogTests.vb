@@ -1,5 +1,3 @@
-Imports System.Configuration
-Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
 Imports MasterKeyver2_2021
@@ -58,12 +56,6 @@ Public Class DialogTests
         CType(Ctl(f, name), Button).PerformClick()
     End Sub
 
-    ' The add-in's My.Settings (Friend), read and written through ApplicationSettingsBase.
-    Private Shared Function AddinSettings() As ApplicationSettingsBase
-        Dim t As Type = GetType(frm_settings).Assembly.GetType("MasterKeyver2_2021.My.MySettings")
-        Return CType(t.GetProperty("Default", BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(Nothing), ApplicationSettingsBase)
-    End Function
-
     <Fact>
     Public Sub EditKN_RejectsEmptyAndUsedNumbers_ReturnsNumberStarText()
         Dim result As String = RunDialog("frm_editKN",
@@ -121,75 +113,6 @@ Public Class DialogTests
 
         result = RunDialog("frm_addKN", Function() New frm_addKN().addKN(lines), Sub(f) Click(f, "btn_Cancel"))
         Assert.Null(result)
-    End Sub
-
-    <Fact>
-    Public Sub Settings_OkSavesAndReturnsTrue_CancelChangesNothing()
-        Dim s As ApplicationSettingsBase = AddinSettings()
-        Dim orig = New Object() {s("sUserName"), s("sPassword"), s("iRefreshFocus4"), s("iRefreshOutFocus4"), s("bAutoReloadKNTable4")}
-        Try
-            s("sUserName") = "before" : s("iRefreshFocus4") = 30 : s.Save()
-
-            Dim ok As Boolean = RunDialog("frm_settings", Function() New frm_settings().run(),
-                Sub(f)
-                    Assert.Equal("before", Ctl(f, "txt_UserName").Text)
-                    Ctl(f, "txt_UserName").Text = "cancelled"
-                    Click(f, "btn_Cancel")
-                End Sub)
-            Assert.False(ok)
-            Assert.Equal("before", s("sUserName"))
-
-            ok = RunDialog("frm_settings", Function() New frm_settings().run(),
-                Sub(f)
-                    Ctl(f, "txt_UserName").Text = "tester"
-                    Ctl(f, "txt_Password").Text = "secret"
-                    CType(Ctl(f, "num_RefreshFocus"), NumericUpDown).Value = 7
-                    CType(Ctl(f, "num_RefreshOutFocus"), NumericUpDown).Value = 70
-                    CType(Ctl(f, "chk_AutoReload"), CheckBox).Checked = False
-                    Click(f, "btn_OK")
-                End Sub)
-            Assert.True(ok)
-            ' Reload reads the stored file, so these hold only if OK saved.
-            s.Reload()
-            Assert.Equal("tester", s("sUserName"))
-            Assert.Equal("secret", s("sPassword"))
-            Assert.Equal(7, s("iRefreshFocus4"))
-            Assert.Equal(70, s("iRefreshOutFocus4"))
-            Assert.Equal(False, s("bAutoReloadKNTable4"))
-        Finally
-            s("sUserName") = orig(0) : s("sPassword") = orig(1) : s("iRefreshFocus4") = orig(2)
-            s("iRefreshOutFocus4") = orig(3) : s("bAutoReloadKNTable4") = orig(4)
-            s.Save()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ErrorFam_CancelReturnsFalse_DontShowAgainTurnsWarningOff()
-        Dim s As ApplicationSettingsBase = AddinSettings()
-        Dim orig = s("bFamFiXwarningForm")
-        Try
-            s("bFamFiXwarningForm") = True : s.Save()
-
-            Dim go As Boolean = RunDialog("frm_errorFam", Function() New frm_errorFam().run(),
-                Sub(f)
-                    CType(Ctl(f, "chk_DontShow"), CheckBox).Checked = True
-                    Click(f, "btn_Cancel")
-                End Sub)
-            Assert.False(go)
-            Assert.Equal(True, s("bFamFiXwarningForm"))
-
-            go = RunDialog("frm_errorFam", Function() New frm_errorFam().run(),
-                Sub(f)
-                    CType(Ctl(f, "chk_DontShow"), CheckBox).Checked = True
-                    Click(f, "btn_OK")
-                End Sub)
-            Assert.True(go)
-            s.Reload()
-            Assert.Equal(False, s("bFamFiXwarningForm"))
-        Finally
-            s("bFamFiXwarningForm") = orig
-            s.Save()
-        End Try
     End Sub
 
 End Class

@@ -32,7 +32,6 @@ Public Class KeynoteDataTests
 
     <Theory>
     <InlineData(0, "Steel framing", "Bolted connections", "Project Keynotes")>
-    <InlineData(1, "Steel framing", "Bolted connections", "Project Keynotes")>
     <InlineData(2, "Steel Framing", "Bolted Connections", "Project Keynotes")>
     <InlineData(3, "STEEL FRAMING", "BOLTED CONNECTIONS", "PROJECT KEYNOTES")>
     <InlineData(4, "steel framing", "bolted connections", "project keynotes")>

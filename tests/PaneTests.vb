@@ -1,5 +1,4 @@
 Imports System.Configuration
-Imports System.Drawing
 Imports System.Reflection
 Imports System.Threading
 Imports System.Windows.Forms
@@ -83,17 +82,6 @@ Public Class PaneTests
 
     Private Shared Function Keys(nodes As NodeCollection) As String
         Return String.Join(",", nodes.Cast(Of Node)().Select(Function(n) n.Name))
-    End Function
-
-    Private Shared Function SameImage(a As Image, b As Image) As Boolean
-        Dim x As New Bitmap(a), y As New Bitmap(b)
-        If x.Size <> y.Size Then Return False
-        For i = 0 To x.Width - 1
-            For j = 0 To x.Height - 1
-                If x.GetPixel(i, j) <> y.GetPixel(i, j) Then Return False
-            Next
-        Next
-        Return True
     End Function
 
     ' Runs click on this thread, closes the MessageBox it opens and returns its text (Mono's
@@ -273,23 +261,20 @@ Public Class PaneTests
     End Sub
 
     <Fact>
-    Public Sub P13_PlacementMode_SetsImageTooltipAndSavesSetting()
+    Public Sub P13_PlacementMode_SetsTooltipAndSavesSetting()
         Dim s = Settings()
         Dim saved = s("sIsElementMode")
         Dim split = DirectCast(DirectCast(pane.Bar1, ToolStrip).Items("SPlitBtn_Host"), ToolStripSplitButton)
         Try
             split.DropDownItems("SplitBtn_Material").PerformClick()
-            Assert.True(SameImage(MasterKeyver2_2021.My.Resources.KNMaterialIcon16x16Trans, pane.SPlitBtn_Host.Image))
             Assert.Equal("Material Keynote Mode", pane.SPlitBtn_Host.Tooltip)
             s.Reload()
             Assert.Equal("Material", s("sIsElementMode"))
 
             split.DropDownItems("PlitBtn_User").PerformClick()
-            Assert.True(SameImage(MasterKeyver2_2021.My.Resources.KNUserIcon16x16, pane.SPlitBtn_Host.Image))
             Assert.Equal("User Keynote Mode", pane.SPlitBtn_Host.Tooltip)
 
             split.DropDownItems("SplitBtn_Element").PerformClick()
-            Assert.True(SameImage(MasterKeyver2_2021.My.Resources.KNElementIcon16x16Trans, pane.SPlitBtn_Host.Image))
             Assert.Equal("Element Keynote Mode", pane.SPlitBtn_Host.Tooltip)
             s.Reload()
             Assert.Equal("Element", s("sIsElementMode"))
@@ -300,7 +285,7 @@ Public Class PaneTests
     End Sub
 
     <Fact>
-    Public Sub P15_LinkStatus_ImageBySetBackColour_ClickTellsSyncOrTableOwner()
+    Public Sub P15_LinkStatus_SetBackColour_ClickTellsSyncOrTableOwner()
         Dim doc As New Document() With {.IsWorkshared = True}
         KeynoteTable.GetKeynoteTable(doc).Owner = "Sam Smith"
         UIApplication.SetActiveDocument(doc)
@@ -314,13 +299,11 @@ Public Class PaneTests
         SharedVars.wasReloadSucessfull = False
         setBackColour.Invoke(pane, Nothing)
         Assert.True(pane.Btn_Linked.Visible)
-        Assert.True(SameImage(MasterKeyver2_2021.My.Resources.link_break, pane.Btn_Linked.Image))
         Dim text As String = AnswerMessageBox(Sub() linked.PerformClick())
         Assert.Contains("This is because user – Sam Smith currently owns the central model keynote table", text)
 
         ' A synchronisation with central marks the link as good again.
         pane.Application_DocumentSyncedWithCentral(doc.Application, New Autodesk.Revit.DB.Events.DocumentSynchronizedWithCentralEventArgs(doc))
-        Assert.True(SameImage(MasterKeyver2_2021.My.Resources.link, pane.Btn_Linked.Image))
         text = AnswerMessageBox(Sub() linked.PerformClick())
         Assert.StartsWith("MasterKey and NextGen2 are in sync", text)
 

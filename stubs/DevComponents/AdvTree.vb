@@ -7,9 +7,7 @@ Namespace DevComponents.AdvTree
 
     Public Enum eExpandButtonType
         Rectangle
-        Ellipse
         Triangle
-        Image
     End Enum
 
     Public Class NodeConnector

@@ -59,15 +59,6 @@ Namespace DevComponents.DotNetBar.Controls
             End Set
         End Property
 
-        Public Property Mask As String
-            Get
-                Return m_Box.Mask
-            End Get
-            Set(value As String)
-                m_Box.Mask = value
-            End Set
-        End Property
-
         Private Sub OnButtonClearClick()
             Dim e As New CancelEventArgs()
             RaiseEvent ButtonClearClick(Me, e)

@@ -9,24 +9,16 @@ Namespace DevComponents.DotNetBar
     Public Enum eCornerType
         Inherit
         Square
-        Rounded
-        Diagonal
     End Enum
     Public Enum eStyleTextAlignment
         Near
-        Center
-        Far
     End Enum
     Public Enum eStyleBorderType
         None
         Solid
-        Dash
-        Dot
     End Enum
     Public Enum eDotNetBarStyle
         OfficeXP
-        Office2003
-        VS2005
         Office2007
         StyleManagerControlled
     End Enum
@@ -44,20 +36,15 @@ Namespace DevComponents.DotNetBar
     Public Enum eImagePosition
         Left
         Right
-        Top
-        Bottom
         Far
     End Enum
     Public Enum eBarType
         Toolbar
         StatusBar
-        MenuBar
     End Enum
     Public Enum eTabStripAlignment
         Top
-        Bottom
         Left
-        Right
     End Enum
     Public Enum eSuperTabStyle
         Office2007
@@ -81,12 +68,10 @@ Namespace DevComponents.DotNetBar
     Public Enum eAlertAnimation
         None
         BottomToTop
-        TopToBottom
     End Enum
     Public Enum eEventSource
         Code
         Mouse
-        Keyboard
     End Enum
     Public Enum eColorSchemePart
         None
@@ -677,7 +662,6 @@ Namespace DevComponents.DotNetBar
 
     Public Class MarkupLinkClickEventArgs
         Inherits EventArgs
-        Public Property HRef As String = ""
         Public Property Text As String = ""
     End Class
 
@@ -720,28 +704,17 @@ Namespace DevComponents.DotNetBar
             Return info
         End Function
 
-        ''' <summary>The info shown now, or Nothing when no tooltip is open.</summary>
-        Public ReadOnly Property VisibleInfo As SuperTooltipInfo
-            Get
-                Return If(m_Popup IsNot Nothing AndAlso m_Popup.Visible, m_Popup.Info, Nothing)
-            End Get
-        End Property
-
         Private Sub Provider_Display(sender As Object, e As EventArgs)
             Dim info = GetSuperTooltip(sender)
             If info Is Nothing Then Return
             Dim r = CType(sender, ISuperTooltipInfoProvider).ComponentRectangle
-            ShowTooltip(info, New Point(r.Left, r.Bottom + 2))
+            HideTooltip()
+            m_Popup = New SuperTooltipPopup(info) With {.Location = New Point(r.Left, r.Bottom + 2)}
+            m_Popup.Show()
         End Sub
 
         Private Sub Provider_Hide(sender As Object, e As EventArgs)
             HideTooltip()
-        End Sub
-
-        Public Sub ShowTooltip(info As SuperTooltipInfo, screenLocation As Point)
-            HideTooltip()
-            m_Popup = New SuperTooltipPopup(info) With {.Location = screenLocation}
-            m_Popup.Show()
         End Sub
 
         Public Sub HideTooltip()
@@ -761,10 +734,8 @@ Namespace DevComponents.DotNetBar
     ''' <summary>The tooltip window: header (bold), body with its image, footer.</summary>
     Friend Class SuperTooltipPopup
         Inherits Form
-        Friend ReadOnly Info As SuperTooltipInfo
 
         Public Sub New(info As SuperTooltipInfo)
-            Me.Info = info
             FormBorderStyle = FormBorderStyle.None
             ShowInTaskbar = False
             TopMost = True

@@ -6,19 +6,16 @@ Namespace DevComponents.DotNetBar.SuperGrid
 
     Public Enum RelativeSelection
         None
-        Primary
         NextCell
     End Enum
 
     Public Enum SelectionGranularity
         Cell
         Row
-        RowWithCellHighlight
     End Enum
 
     Public Enum ColumnAutoSizeMode
         NotSet
-        None
         Fill
     End Enum
 

@@ -1,6 +1,6 @@
 ' Small working replacement of the SMTP server that the error report (shared_Error.SendMail) sends its mail through.
-' Listens on 127.0.0.1:<port>: EHLO/HELO, STARTTLS (certificate mailserver.pfx, for localhost and 127.0.0.1),
-' AUTH LOGIN/PLAIN (any credentials: a sign-in stand-in), MAIL, RCPT, DATA, RSET, NOOP, QUIT.
+' Listens on 127.0.0.1:<port>: EHLO, STARTTLS (certificate mailserver.pfx, for localhost and 127.0.0.1),
+' AUTH LOGIN/PLAIN (any credentials: a sign-in stand-in), MAIL, RCPT, DATA, QUIT.
 ' Each message received is stored as a file <date>-<time>-<n>.eml in the folder given.
 ' Start: mono MailServer.exe <port> <folder>   (tests: SmtpServer.Start(port, folder) / SmtpServer.Stop())
 
@@ -77,8 +77,6 @@ Public Class SmtpServer
                         Else
                             Reply(stream, "250-localhost" & vbCrLf & "250-STARTTLS" & vbCrLf & "250 8BITMIME")
                         End If
-                    Case "HELO"
-                        Reply(stream, "250 localhost")
                     Case "STARTTLS"
                         Reply(stream, "220 2.0.0 Ready to start TLS")
                         Dim ssl As New SslStream(stream, False)
@@ -126,12 +124,6 @@ Public Class SmtpServer
                             recipients.Clear()
                             Reply(stream, "250 2.0.0 OK stored as " & name)
                         End If
-                    Case "RSET"
-                        sender = Nothing
-                        recipients.Clear()
-                        Reply(stream, "250 2.0.0 OK")
-                    Case "NOOP"
-                        Reply(stream, "250 2.0.0 OK")
                     Case "QUIT"
                         Reply(stream, "221 2.0.0 Bye")
                         Exit Do

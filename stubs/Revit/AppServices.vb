@@ -79,25 +79,6 @@ Namespace Autodesk.Revit.ApplicationServices
             RaiseDocumentOpened(doc)
             Return doc
         End Function
-
-        Public Sub RaiseDocumentCreated(doc As Document)
-            RaiseEvent DocumentCreated(Application, New DocumentCreatedEventArgs(doc))
-        End Sub
-
-        Public Sub RaiseDocumentSaved(doc As Document)
-            RaiseEvent DocumentSaved(Application, New DocumentSavedEventArgs(doc))
-        End Sub
-
-        ''' <summary>Host side: returns the options as the handlers left them.</summary>
-        Public Function RaiseDocumentSynchronizingWithCentral(doc As Document) As SynchronizeWithCentralOptions
-            Dim args As New DocumentSynchronizingWithCentralEventArgs(doc, New SynchronizeWithCentralOptions)
-            RaiseEvent DocumentSynchronizingWithCentral(Application, args)
-            Return args.Options
-        End Function
-
-        Public Sub RaiseDocumentSynchronizedWithCentral(doc As Document)
-            RaiseEvent DocumentSynchronizedWithCentral(Application, New DocumentSynchronizedWithCentralEventArgs(doc))
-        End Sub
     End Class
 
 End Namespace

@@ -5,7 +5,6 @@ Namespace Autodesk.Revit.Attributes
     Public Enum TransactionMode As Integer
         Automatic = 0
         Manual = 1
-        [ReadOnly] = 2
     End Enum
 
     Public Enum RegenerationOption As Integer

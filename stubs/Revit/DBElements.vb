@@ -9,7 +9,6 @@ Namespace Autodesk.Revit.DB
     ''' "User") is used by number only.
     ''' </summary>
     Public Enum BuiltInParameter As Integer
-        INVALID = -1
         KEY_VALUE = -1140418
         KEYNOTE_NUMBER = -1140419
         ALL_MODEL_KEYNOTE = -1140420
@@ -264,7 +263,6 @@ Namespace Autodesk.Revit.DB
     Public Enum ExternalDBApplicationResult As Integer
         Succeeded = 0
         Failed = 1
-        Cancelled = 2
     End Enum
 
 End Namespace

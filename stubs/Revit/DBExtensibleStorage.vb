@@ -5,8 +5,6 @@ Namespace Autodesk.Revit.DB.ExtensibleStorage
 
     Public Enum AccessLevel As Integer
         [Public] = 1
-        Vendor = 2
-        Application = 3
     End Enum
 
     Public Class SchemaBuilder

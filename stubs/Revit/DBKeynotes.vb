@@ -82,7 +82,6 @@ Namespace Autodesk.Revit.DB
         Uninitialized = 0
         Failure = 1
         Success = 2
-        ResourceAlreadyCurrent = 3
     End Enum
 
     ''' <summary>

@@ -101,25 +101,17 @@ Namespace Autodesk.Revit.DB
     End Class
 
     Public Class RelinquishOptions
-        Public ReadOnly Property RelinquishEverything As Boolean
         Public Property CheckedOutElements As Boolean
 
         Public Sub New(relinquishEverything As Boolean)
-            Me.RelinquishEverything = relinquishEverything
             CheckedOutElements = relinquishEverything
         End Sub
     End Class
 
+    ''' <summary>The stand-in synchronizes nothing with a central model, so the options are not kept.</summary>
     Public Class SynchronizeWithCentralOptions
-        Private mRelinquish As RelinquishOptions = New RelinquishOptions(False)
-
         Public Sub SetRelinquishOptions(options As RelinquishOptions)
-            mRelinquish = options
         End Sub
-
-        Public Function GetRelinquishOptions() As RelinquishOptions
-            Return mRelinquish
-        End Function
     End Class
 
 End Namespace

@@ -31,7 +31,6 @@ Namespace Autodesk.Revit.DB
 
     Public Enum ChangePriority As Integer
         Views = 12
-        Annotations = 14
     End Enum
 
     ''' <summary>Which changes a trigger reacts to: element addition, or any change.</summary>

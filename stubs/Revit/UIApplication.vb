@@ -1,7 +1,7 @@
 ' Part of the plain stand-in of the host program's API (Autodesk Revit): Autodesk.Revit.UI applications, documents,
-' command interfaces. One host session per process: the UI events, registered dockable panes, the active document,
-' posted commands and a pending drag-and-drop are shared by every UIApplication/UIControlledApplication object, as in
-' the host. A host program raises the UI events with the public Raise... methods of UIApplication.
+' command interfaces. One host session per process: the UI events, registered dockable panes and the active document
+' are shared by every UIApplication/UIControlledApplication object, as in the host. A host program raises ViewActivated
+' with UIApplication.RaiseViewActivated; the stand-in raises no other UI event.
 Imports Autodesk.Revit.DB
 Imports Autodesk.Revit.UI.Events
 
@@ -151,11 +151,6 @@ Namespace Autodesk.Revit.UI
         Friend Shared ReadOnly VisibilityChangedHandlers As New HandlerList(Of DockableFrameVisibilityChangedEventArgs)
         Friend Shared ReadOnly Panes As New Dictionary(Of Guid, DockablePane)
         Private Shared activeUIDoc As UIDocument
-        Private Shared pendingDropData As Object
-        Private Shared pendingDropHandler As IDropHandler
-
-        ''' <summary>Commands posted with PostCommand, oldest first (the stand-in runs none; a host or test reads them).</summary>
-        Public Shared ReadOnly PostedCommands As New Queue(Of RevitCommandId)
 
         Public Sub New(application As Autodesk.Revit.ApplicationServices.Application)
             Me.Application = application
@@ -190,28 +185,15 @@ Namespace Autodesk.Revit.UI
             Return FindPane(id)
         End Function
 
+        ''' <summary>The stand-in runs no host commands.</summary>
         Public Sub PostCommand(commandId As RevitCommandId)
-            SyncLock PostedCommands
-                PostedCommands.Enqueue(commandId)
-            End SyncLock
         End Sub
 
-        ''' <summary>Starts a drag; the drop happens when the host calls PerformPendingDrop.</summary>
+        ''' <summary>Starts a drag; the stand-in has no views to drop on.</summary>
         Public Shared Sub DoDragDrop(data As Object, handler As IDropHandler)
-            pendingDropData = data
-            pendingDropHandler = handler
         End Sub
 
-        ''' <summary>Host: the user drops the dragged data on the active view: the handler's Execute runs. False when no drag is pending.</summary>
-        Public Shared Function PerformPendingDrop() As Boolean
-            Dim h = pendingDropHandler
-            If h Is Nothing Then Return False
-            pendingDropHandler = Nothing
-            h.Execute(activeUIDoc, pendingDropData)
-            Return True
-        End Function
-
-        ''' <summary>Host: forgets the session (event handlers, panes, active document, posted commands, pending drop and external events).</summary>
+        ''' <summary>Host: forgets the session (event handlers, panes, active document and external events).</summary>
         Public Shared Sub ResetSession()
             IdlingHandlers.Clear()
             ViewActivatedHandlers.Clear()
@@ -222,15 +204,7 @@ Namespace Autodesk.Revit.UI
                 Panes.Clear()
             End SyncLock
             activeUIDoc = Nothing
-            pendingDropHandler = Nothing
-            SyncLock PostedCommands
-                PostedCommands.Clear()
-            End SyncLock
             ExternalEvent.ClearPending()
-        End Sub
-
-        Public Sub RaiseIdling()
-            IdlingHandlers.Raise(Me, New IdlingEventArgs())
         End Sub
 
         ''' <summary>Host: makes currentView's document active and raises ViewActivated.</summary>
@@ -238,40 +212,6 @@ Namespace Autodesk.Revit.UI
             If currentView IsNot Nothing Then SetActiveDocument(currentView.Document)
             ViewActivatedHandlers.Raise(Me, New ViewActivatedEventArgs(currentView, previousView))
         End Sub
-
-        ''' <summary>Host: raises DialogBoxShowing; returns the result code a handler chose with OverrideResult (0: none, the dialog shows).</summary>
-        Public Function RaiseDialogBoxShowing(dialogId As String) As Integer
-            Dim e As New DialogBoxShowingEventArgs(dialogId)
-            DialogBoxShowingHandlers.Raise(Me, e)
-            Return e.OverriddenResult
-        End Function
-
-        Public Sub RaiseDockableFrameFocusChanged(focusGained As Boolean)
-            FocusChangedHandlers.Raise(Me, New DockableFrameFocusChangedEventArgs(focusGained))
-        End Sub
-
-        Public Sub RaiseDockableFrameVisibilityChanged()
-            VisibilityChangedHandlers.Raise(Me, New DockableFrameVisibilityChangedEventArgs())
-        End Sub
-
-        ''' <summary>Host: a WinForms timer on the calling thread that, while the host is idle, runs the pending
-        ''' external events and then raises Idling, again and again. Stop it to end.</summary>
-        Public Function StartIdleLoop(intervalMs As Integer) As System.Windows.Forms.Timer
-            Dim t As New System.Windows.Forms.Timer With {.Interval = intervalMs}
-            Dim busy As Boolean = False
-            AddHandler t.Tick, Sub()
-                                   If busy Then Return
-                                   busy = True
-                                   Try
-                                       ExternalEvent.RunPending(Me)
-                                       RaiseIdling()
-                                   Finally
-                                       busy = False
-                                   End Try
-                               End Sub
-            t.Start()
-            Return t
-        End Function
 
         Public Custom Event Idling As EventHandler(Of IdlingEventArgs)
             AddHandler(value As EventHandler(Of IdlingEventArgs))

@@ -1,5 +1,5 @@
 ' Part of the plain stand-in of the host program's API (Autodesk Revit): Autodesk.Revit.UI.Events arguments. The host
-' raises these events through UIApplication.Raise... methods.
+' raises ViewActivated through UIApplication.RaiseViewActivated; the others have no raiser here.
 Imports Autodesk.Revit.DB
 
 Namespace Autodesk.Revit.UI.Events
@@ -28,17 +28,14 @@ Namespace Autodesk.Revit.UI.Events
 
     Public Class DialogBoxShowingEventArgs
         Inherits EventArgs
-        Friend OverriddenResult As Integer
-
         Public Sub New(dialogId As String)
             Me.DialogId = dialogId
         End Sub
 
         Public ReadOnly Property DialogId As String
 
-        ''' <summary>Dismisses the dialog with the given result code instead of showing it.</summary>
+        ''' <summary>The stand-in shows no host dialogs, so there is none to dismiss.</summary>
         Public Function OverrideResult(resultCode As Integer) As Boolean
-            OverriddenResult = resultCode
             Return True
         End Function
     End Class

@@ -1,6 +1,5 @@
 ' Part of the plain stand-in of the host program's API (Autodesk Revit): Autodesk.Revit.UI external events. Raise only
-' queues; the host runs the queued handlers on its own thread with ExternalEvent.RunPending(uiapp) (or
-' UIApplication.StartIdleLoop).
+' queues; the host runs the queued handlers on its own thread with ExternalEvent.RunPending(uiapp).
 Namespace Autodesk.Revit.UI
 
     Public Interface IExternalEventHandler
@@ -44,15 +43,6 @@ Namespace Autodesk.Revit.UI
             Next
             Return batch.Length
         End Function
-
-        ''' <summary>Host: how many raised handlers wait to run.</summary>
-        Public Shared ReadOnly Property PendingCount As Integer
-            Get
-                SyncLock pending
-                    Return pending.Count
-                End SyncLock
-            End Get
-        End Property
 
         Friend Shared Sub ClearPending()
             SyncLock pending

@@ -15,10 +15,6 @@ Namespace Autodesk.Revit.UI.Selection
     End Interface
 
     Public Class Selection
-        ''' <summary>Test hook: when it holds an id, the next PickObject picks that element itself (if the filter allows it;
-        ''' otherwise the pick is cancelled).</summary>
-        Public Shared ReadOnly TestPicks As New Queue(Of ElementId)
-
         Private ReadOnly doc As Document
         Private ids As New List(Of ElementId)
 
@@ -36,11 +32,6 @@ Namespace Autodesk.Revit.UI.Selection
         End Sub
 
         Public Function PickObject(objectType As ObjectType, selectionFilter As ISelectionFilter, statusPrompt As String) As Reference
-            Dim answer As ElementId = Nothing
-            SyncLock TestPicks
-                If TestPicks.Count > 0 Then answer = TestPicks.Dequeue()
-            End SyncLock
-
             Dim candidates As New List(Of Element)
             For Each e As Element In New FilteredElementCollector(doc).WherePasses(New ElementIsElementTypeFilter(True))
                 If selectionFilter Is Nothing OrElse selectionFilter.AllowElement(e) Then candidates.Add(e)
@@ -64,14 +55,6 @@ Namespace Autodesk.Revit.UI.Selection
                 frm.Controls.Add(cancel)
                 frm.AcceptButton = ok
                 frm.CancelButton = cancel
-                If answer IsNot Nothing Then
-                    AddHandler frm.Shown, Sub()
-                                              frm.BeginInvoke(New MethodInvoker(Sub()
-                                                                                    lst.SelectedIndex = candidates.FindIndex(Function(c) c.Id.ToString() = answer.ToString())
-                                                                                    If lst.SelectedIndex >= 0 Then ok.PerformClick() Else cancel.PerformClick()
-                                                                                End Sub))
-                                          End Sub
-                End If
                 If frm.ShowDialog() = DialogResult.OK AndAlso lst.SelectedIndex >= 0 Then picked = candidates(lst.SelectedIndex)
             End Using
 

@@ -128,7 +128,7 @@ Public Class SpecService
                     If File.Exists(practice) Then res.Add(XDocument.Load(practice).Root.Elements())
                 End If
                 Return res
-            Case "GetSpecDoc", "GetSpecDoc2"
+            Case "GetSpecDoc"
                 Dim doc = FindDocument(p("SpecGUID"))
                 Return New XElement("SpecDataResponse", doc.Root.Element("SpecData"))
             Case "GetSpecDocLastUpdated"
