@@ -190,12 +190,13 @@ Public Class CommandTests
         uiCtrl.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", New TestPaneProvider)
         Dim pane As DockablePane = uiCtrl.GetDockablePane(SharedVars.docPaneID)
         pane.Hide()
+        SharedVars.RevitInstanceGUID = Guid.NewGuid().ToString()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID)
         Dim saved As New List(Of Object) From {Settings().sUserName, Settings().sPassword, Settings().sInstallFolder, SharedVars.revitVer}
         Try
             Settings().sUserName = "mk" & Guid.NewGuid().ToString("N").Substring(0, 10) : Settings().sPassword = "secret"
             Settings().sInstallFolder = service.ConnectorFolder & Path.DirectorySeparatorChar : SharedVars.revitVer = ""
-            SharedVars.RevitInstanceGUID = Guid.NewGuid().ToString()
-            Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "masterKey", SharedVars.RevitInstanceGUID))
+            Directory.CreateDirectory(folder)
             SharedVars.Registered = False
             TaskDialog.LastShown = Nothing
             TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok)
@@ -211,6 +212,7 @@ Public Class CommandTests
         Finally
             Settings().sUserName = saved(0) : Settings().sPassword = saved(1) : Settings().sInstallFolder = saved(2) : SharedVars.revitVer = saved(3)
             TaskDialog.TestAnswers.Clear()
+            Directory.Delete(folder, True)
         End Try
     End Sub
 
