@@ -289,7 +289,7 @@ Public Class Form1
 
             Dim mail As New MailMessage()
 
-            smtpMail.Credentials = New System.Net.NetworkCredential("mailer@connector.example", "<smtp-password>")
+            smtpMail.Credentials = New System.Net.NetworkCredential(My.Settings.sConnectorMailUser, My.Settings.sConnectorMailPassword)
             smtpMail.Host = "smtp.gmail.com"
             ' Port 587 needs EnableSsl so the connection is upgraded before credentials are sent.
             smtpMail.EnableSsl = True

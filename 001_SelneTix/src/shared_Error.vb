@@ -63,7 +63,7 @@ Module shared_Error
             Dim SmtpServer As New System.Net.Mail.SmtpClient(My.Settings.sMailHost, My.Settings.iMailPort)
             Dim SmtpMail As New System.Net.Mail.MailMessage
 
-            SmtpServer.Credentials = New NetworkCredential("errorreports@mail.example", "<SMTP_PASSWORD>")
+            SmtpServer.Credentials = New NetworkCredential(My.Settings.sMailUser, My.Settings.sMailPassword)
             SmtpServer.Host = My.Settings.sMailHost
             SmtpServer.EnableSsl = True
             SmtpMail = New System.Net.Mail.MailMessage()

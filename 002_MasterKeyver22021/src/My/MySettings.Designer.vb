@@ -149,5 +149,29 @@ Namespace My
                 Me("iMailPort") = value
             End Set
         End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("errorreports@mail.example")>  _
+        Public Property sMailUser() As String
+            Get
+                Return CType(Me("sMailUser"),String)
+            End Get
+            Set
+                Me("sMailUser") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<SMTP_PASSWORD>")>  _
+        Public Property sMailPassword() As String
+            Get
+                Return CType(Me("sMailPassword"),String)
+            End Get
+            Set
+                Me("sMailPassword") = value
+            End Set
+        End Property
     End Class
 End Namespace
