@@ -84,4 +84,14 @@ Public Class MailTests
         Assert.Contains(vbLf & "Jane : Doe" & vbLf, Body(mails(0)))
         Assert.Equal({"email sent sucessfully"}, boxes)
     End Sub
+
+    <Fact>
+    Public Sub EmptyTypedAddressGivesTheFixedSender()
+        Dim boxes As New List(Of String)
+        Dim mails = ReportByMail("Jane Doe", "", boxes)
+        Assert.Single(mails)
+        Assert.Equal("support@connector.example", Header(mails(0), "From"))
+        Assert.Equal("Masterspec to Revit Connector Error Report - Jane Doe", Header(mails(0), "Subject"))
+        Assert.Equal({"email sent sucessfully"}, boxes)
+    End Sub
 End Class

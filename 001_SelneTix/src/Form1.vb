@@ -303,8 +303,8 @@ Public Class Form1
             Dim arr() As String = Split(email, "*")
 
             ' A '*' typed in either field yields more than two parts, so the fixed sender and
-            ' plain subject are used.
-            If arr.Count() = 2 Then
+            ' plain subject are used. An empty address also gives the fixed sender.
+            If arr.Count() = 2 AndAlso arr(1) <> "" Then
                 msg.From = New MailAddress(arr(1))
             Else
                 msg.From = New MailAddress("support@connector.example")

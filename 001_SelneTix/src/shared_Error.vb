@@ -71,9 +71,9 @@ Module shared_Error
             Dim combo = myform.getEmailcredentials()
             ' The text is read as "name*address". With exactly two parts, the address becomes the
             ' sender and the name is added to the subject, so "name*a@b" gives From a@b and a
-            ' subject ending " - name". Any other count uses the default sender.
+            ' subject ending " - name". An empty address or any other count uses the default sender.
             Dim myArr() = Split(combo, "*")
-            If myArr.Count = 2 Then
+            If myArr.Count = 2 AndAlso myArr(1) <> "" Then
                 SmtpMail.From = New System.Net.Mail.MailAddress(myArr(1))
             Else
                 SmtpMail.From = New System.Net.Mail.MailAddress("support@connector.example")
