@@ -299,6 +299,7 @@ Public Class Form1
 
             Dim clsemail As New frm_email
             Dim email As String = clsemail.getEmailcredentials()
+            clsemail.Dispose()
 
             Dim arr() As String = Split(email, "*")
 
@@ -322,6 +323,8 @@ Public Class Form1
             ' arr(1) always exists.
             msg.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) & System.Environment.NewLine & arr(0) & " : " & arr(1) & System.Environment.NewLine & ex.Message.ToString() & System.Environment.NewLine & System.Environment.NewLine & "----------------------------------------------------------" & System.Environment.NewLine & System.Environment.NewLine & ex.StackTrace.ToString()
             smtpMail.Send(msg)
+            msg.Dispose()
+            smtpMail.Dispose()
             MsgBox("email sent sucessfully")
 
         Catch ex1 As Exception

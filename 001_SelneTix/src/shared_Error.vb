@@ -69,6 +69,7 @@ Module shared_Error
             SmtpMail = New System.Net.Mail.MailMessage()
             Dim myform = New frm_email
             Dim combo = myform.getEmailcredentials()
+            myform.Dispose()
             ' The text is read as "name*address". With exactly two parts, the address becomes the
             ' sender and the name is added to the subject, so "name*a@b" gives From a@b and a
             ' subject ending " - name". An empty address or any other count uses the default sender.
@@ -94,6 +95,8 @@ Module shared_Error
 
             SmtpMail.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) + Environment.NewLine + senderText + Environment.NewLine + ex.Message.ToString + Environment.NewLine + Environment.NewLine + "----------------------------------------------------------" + Environment.NewLine + Environment.NewLine + ex.StackTrace.ToString
             SmtpServer.Send(SmtpMail)
+            SmtpMail.Dispose()
+            SmtpServer.Dispose()
             MsgBox("email sent sucessfully")
 
         Catch mailEx As Exception
