@@ -22,7 +22,7 @@ Public Class ConnectorTests
         Return XElement.Load(Path.Combine(outDir, name))
     End Function
 
-    Private Function Upload(wsGuid As String, clauseGuid As String, keynoteGuid As String, keynoteId As String, text As String, isActive As String) As XElement
+    Private Function UploadFile(wsGuid As String, clauseGuid As String, keynoteGuid As String, keynoteId As String, text As String, isActive As String) As XElement
         Dim x = <Specification><SpecGUID><%= SpecServiceFixture.SpecA %></SpecGUID><WorkSections><WorkSection>
                     <WorkSectionGUID><%= wsGuid %></WorkSectionGUID><Clauses><Clause><ClauseGUID><%= clauseGuid %></ClauseGUID>
                     <Keynotes><Keynote><KeynoteGUID><%= keynoteGuid %></KeynoteGUID><KeynoteID><%= keynoteId %></KeynoteID>
@@ -30,6 +30,11 @@ Public Class ConnectorTests
                         <PeopleGUID_UpdatedBy_Client></PeopleGUID_UpdatedBy_Client><IsActive><%= isActive %></IsActive>
                     </Keynote></Keynotes></Clause></Clauses></WorkSection></WorkSections></Specification>
         x.Save(Path.Combine(outDir, "CBIkeyNoteUpload.xml"))
+        Return x
+    End Function
+
+    Private Function Upload(wsGuid As String, clauseGuid As String, keynoteGuid As String, keynoteId As String, text As String, isActive As String) As XElement
+        UploadFile(wsGuid, clauseGuid, keynoteGuid, keynoteId, text, isActive)
         Assert.Equal(0, Run("CBIKN"))
         Return Out("CBIKeyNoteReturn.xml").Element("SynchKeynotesUp")
     End Function
@@ -99,6 +104,19 @@ Public Class ConnectorTests
         Dim ret = Upload("", "", "uk-a-0001", "PK1", "Site specific note", "true")
         Dim kn = ret.Element("Keynotes_Custom").Elements().Single(Function(k) k.<KeynoteGUID_Custom>.Value = "uk-a-0001")
         Assert.Equal("True", kn.<IsDeleted_Custom>.Value)
+    End Sub
+
+    ' C5: a keynote lacking its text is not uploaded, and the run fails like a failed call.
+    <Fact>
+    Public Sub C5_keynote_lacking_its_text_is_not_uploaded()
+        Dim newGuid As String = Guid.NewGuid().ToString()
+        Dim x = UploadFile("ws-a-0001", "cl-a-0002", newGuid, "", "Fillet weld 6mm", "false")
+        x...<KeynoteText>.Remove()
+        x.Save(Path.Combine(outDir, "CBIkeyNoteUpload.xml"))
+        Assert.Equal(1, Run("CBIKN"))
+        Assert.False(File.Exists(Path.Combine(outDir, "CBIKeyNoteReturn.xml")))
+        Assert.Equal(0, Run(SpecServiceFixture.SpecA))
+        Assert.DoesNotContain(newGuid, File.ReadAllText(Path.Combine(outDir, "full_" & SpecServiceFixture.SpecA & ".xml")))
     End Sub
 
     <Fact>

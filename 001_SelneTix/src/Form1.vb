@@ -131,9 +131,8 @@ Public Class Form1
 
                                     Next
 
-                                    ' A missing child element inside this block is swallowed, and
-                                    ' the upload goes ahead with whatever values were read before
-                                    ' it.
+                                    ' A missing child element inside this block is passed on to the
+                                    ' Catch below, so nothing is uploaded and the exit code is 1.
                                     Try
                                         nodes = ckeynote.DocumentElement.SelectNodes("/Specification/WorkSections/WorkSection")
                                         For Each pwsect As XmlNode In nodes
@@ -175,7 +174,7 @@ Public Class Form1
                                         End If
 
                                     Catch ex As Exception
-
+                                        Throw
                                     End Try
                                     ' The client is created only after parsing, so a parse failure
                                     ' never opens a connection.
