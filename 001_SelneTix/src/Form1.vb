@@ -8,7 +8,7 @@ Public Class Form1
 
     ''' <summary>
     ''' Dispatches on the command-line arguments and always closes the form at the end. Exit code 0
-    ''' means success, 1 means no arguments or a failed request, and 2 means a blank parameter.
+    ''' means success, 1 means missing arguments or a failed request, and 2 means a blank parameter.
     ''' </summary>
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
@@ -18,7 +18,7 @@ Public Class Form1
             Dim docid As String = ""
             Dim lastupdated As Boolean = False
             ' args(0) is the executable path. Arguments 2 to 4 are read with no length check, so
-            ' fewer than four arguments throw into the outer Catch, which sets no exit code.
+            ' fewer than four arguments throw into the outer Catch, which sets exit code 1.
             If args.Length > 1 Then
                 Dim docarg As String = args(1)
                 ' A "prefix#id" argument sets fullspec and keeps only the part after the first
@@ -232,7 +232,7 @@ Public Class Form1
             End If
 
         Catch ex As Exception
-
+            System.Environment.ExitCode = 1
         End Try
         ' Closing the startup form ends the run, so no window stays open.
         Me.Close()
