@@ -219,6 +219,7 @@ Public Class ExtEvent
                                 elem.Parameter(CType(-1140418, BuiltInParameter)).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
@@ -232,6 +233,7 @@ Public Class ExtEvent
                                 elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
@@ -244,6 +246,7 @@ Public Class ExtEvent
                                 elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
