@@ -105,10 +105,10 @@ Public Class ExtEvent
                 ' the resource change runs.
                 If timer2 Is Nothing = True Then
                     timer2 = New System.Windows.Forms.Timer
+                    AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 End If
 
                 timer2.Interval = timer_interval
-                AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 timer2.Start()
                 changeResource2(app.ActiveUIDocument.Document)
             Case "writePGUID"
@@ -123,10 +123,10 @@ Public Class ExtEvent
                 AddHandler app.Idling, AddressOf revitidol
                 If timer2 Is Nothing = True Then
                     timer2 = New System.Windows.Forms.Timer
+                    AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 End If
 
                 timer2.Interval = timer_interval
-                AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 timer2.Start()
 
                 Try
