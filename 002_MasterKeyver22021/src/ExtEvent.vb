@@ -429,15 +429,16 @@ Public Class ExtEvent
         ' Starts empty so that the logging below runs and reports 0 even when the reload throws.
         Dim failureMessages As List(Of FailureMessage) = New List(Of FailureMessage)()
 
+        Dim transaction4 As Transaction = Nothing
         Try
             SharedCode.Logger("Going to reload Reosurce.")
 
-            ' ManRefresh marks a reload in progress; it is cleared only after the commit succeeds.
+            ' ManRefresh marks a reload in progress; it is cleared when the reload ends, failed or not.
             SharedVars.ManRefresh = True
 
             Dim doc As Document = SharedCode.get_cDoc
             Dim table As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
-            Dim transaction4 As Transaction = New Transaction(doc, "Reload")
+            transaction4 = New Transaction(doc, "Reload")
 
             transaction4.Start()
             table.Reload(results)
@@ -447,6 +448,8 @@ Public Class ExtEvent
             SharedVars.ManRefresh = False
             SharedCode.Logger("Sucessfully Reloaded Resource.")
         Catch ex As Exception
+            If transaction4 IsNot Nothing AndAlso transaction4.GetStatus() = TransactionStatus.Started Then transaction4.RollBack()
+            SharedVars.ManRefresh = False
             SharedCode.Logger(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
         End Try
 

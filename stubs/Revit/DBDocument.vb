@@ -200,6 +200,10 @@ Namespace Autodesk.Revit.DB
 
         Public ReadOnly Property Name As String
 
+        Public Function GetStatus() As TransactionStatus
+            Return mStatus
+        End Function
+
         Public Function Start() As TransactionStatus
             If mStatus = TransactionStatus.Started Then Throw New Exceptions.InvalidOperationException("The transaction has already been started.")
             mDoc.BeginTransaction(Me)
