@@ -3,7 +3,7 @@ Imports Autodesk.Revit.UI
 Imports MasterKeyver2_2021
 
 ' S1 and E3: the model's keynote table fed from a downloaded specification through the add-in's
-' external resource server, and read back by the current-keynotes external event.
+' external resource server, and read back by the current-keynotes external event; X4's label from the keynote file.
 <Collection("AddinSession")>
 Public Class KeynoteTableTests
     Implements IDisposable
@@ -69,6 +69,24 @@ Public Class KeynoteTableTests
         Dim unbuilt As New KeyBasedTreeEntriesLoadContent
         KeynotesDatabase.LoadKeynoteEntries("1", unbuilt)
         Assert.Throws(Of Autodesk.Revit.Exceptions.InvalidOperationException)(Sub() unbuilt.LoadStatus = ExternalResourceLoadStatus.Success)
+    End Sub
+
+    ' X4: the pane's label takes the document name from the keynote file's marker line (none without it); the file is
+    ' free again after each read.
+    <Fact>
+    Public Sub X4_DocNameReadFromKeynoteFileMarker_FileReleasedAfterEachRead()
+        Dim knFile As String = Path.Combine(s.Folder, "Tower A - Main Spec.txt")
+        File.WriteAllLines(knFile, {"#DortedexDocName = Tower A - Main Spec", "F10" & vbTab & "Steel framing"})
+        SharedVars.docKNPathLoc = knFile
+        Try
+            Assert.Equal("Tower A - Main Spec", SharedCode.readPIDOcNameStr())
+            File.Open(knFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+            File.WriteAllLines(knFile, {"F10" & vbTab & "Steel framing"})
+            Assert.Null(SharedCode.readPIDOcNameStr())
+            File.Open(knFile, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+        Finally
+            SharedVars.docKNPathLoc = ""
+        End Try
     End Sub
 
     <Fact>

@@ -1619,11 +1619,12 @@ Module SharedCode
             While Not dataIn Is Nothing
                 If dataIn.StartsWith("#DortedexDocName = ") Then
                     Dim n As String = dataIn.Replace("#DortedexDocName = ", "")
-
+                    strm.Close()
                     Return n
                 End If
                 dataIn = strm.ReadLine
             End While
+            strm.Close()
         Catch ex As Exception
 
             Return Nothing
