@@ -54,7 +54,8 @@ Public Class FamilyFixCommand
             MessageBox.Show("You can now edit your family", "Family Edit", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return Result.Succeeded
         Catch ex As Exception
-            Return Result.Cancelled
+            message = ex.Message
+            Return Result.Failed
         End Try
 
     End Function
