@@ -105,10 +105,10 @@ Public Class ExtEvent
                 ' the resource change runs.
                 If timer2 Is Nothing = True Then
                     timer2 = New System.Windows.Forms.Timer
+                    AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 End If
 
                 timer2.Interval = timer_interval
-                AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 timer2.Start()
                 changeResource2(app.ActiveUIDocument.Document)
             Case "writePGUID"
@@ -123,10 +123,10 @@ Public Class ExtEvent
                 AddHandler app.Idling, AddressOf revitidol
                 If timer2 Is Nothing = True Then
                     timer2 = New System.Windows.Forms.Timer
+                    AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 End If
 
                 timer2.Interval = timer_interval
-                AddHandler timer2.Tick, New System.EventHandler(AddressOf Timer2_Tick)
                 timer2.Start()
 
                 Try
@@ -219,6 +219,7 @@ Public Class ExtEvent
                                 elem.Parameter(CType(-1140418, BuiltInParameter)).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
@@ -232,6 +233,7 @@ Public Class ExtEvent
                                 elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
@@ -244,6 +246,7 @@ Public Class ExtEvent
                                 elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
+                                trans_orphan.RollBack()
                                 foundone = True
                             End If
                         Catch ex As Exception
@@ -426,15 +429,16 @@ Public Class ExtEvent
         ' Starts empty so that the logging below runs and reports 0 even when the reload throws.
         Dim failureMessages As List(Of FailureMessage) = New List(Of FailureMessage)()
 
+        Dim transaction4 As Transaction = Nothing
         Try
             SharedCode.Logger("Going to reload Reosurce.")
 
-            ' ManRefresh marks a reload in progress; it is cleared only after the commit succeeds.
+            ' ManRefresh marks a reload in progress; it is cleared when the reload ends, failed or not.
             SharedVars.ManRefresh = True
 
             Dim doc As Document = SharedCode.get_cDoc
             Dim table As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
-            Dim transaction4 As Transaction = New Transaction(doc, "Reload")
+            transaction4 = New Transaction(doc, "Reload")
 
             transaction4.Start()
             table.Reload(results)
@@ -444,6 +448,8 @@ Public Class ExtEvent
             SharedVars.ManRefresh = False
             SharedCode.Logger("Sucessfully Reloaded Resource.")
         Catch ex As Exception
+            If transaction4 IsNot Nothing AndAlso transaction4.GetStatus() = TransactionStatus.Started Then transaction4.RollBack()
+            SharedVars.ManRefresh = False
             SharedCode.Logger(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
         End Try
 
