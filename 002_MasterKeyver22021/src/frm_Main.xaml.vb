@@ -133,7 +133,7 @@ Public Class frm_Main
                             '---------------------------------------------------------------
                             If keyNotecol.Count > 1 Then
                                 keyNoteDescript = keyNotecol(1)
-                                KN_GUID = keyNotecol(2)
+                                If keyNotecol.Count > 2 Then KN_GUID = keyNotecol(2)
                             End If
                             ' need to check for level of keynote by
                             If keyNoteDescript = "" Then
@@ -284,7 +284,7 @@ Public Class frm_Main
                             '---------------------------------------------------------------
                             If keyNotecol.Count > 1 Then
                                 keyNoteDescript = keyNotecol(1)
-                                KN_GUID = keyNotecol(2)
+                                If keyNotecol.Count > 2 Then KN_GUID = keyNotecol(2)
                             End If
                             ' need to check for level of keynote by
                             If keyNoteDescript = "" Then
@@ -364,9 +364,10 @@ Public Class frm_Main
             tvi.ExpandSubtree()
             If TD_DeleteKNQuestion() = True Then    'question Box and then set thing set up to be a user keynote
                 listToDelete.Clear()
-                ' This rebuilds the file line as key, TAB, description, TAB, parent key. A line is
-                ' removed only if it matches this text exactly.
-                listToDelete.Add(tvi.Tag(0) + vbTab + tvi.Tag(1) + vbTab + tvi.Tag(2))
+                ' This rebuilds the file line as key, TAB, description, TAB, parent key, leaving out
+                ' the columns the line did not have. A line is removed only if it matches this text
+                ' exactly.
+                listToDelete.Add(String.Join(vbTab, CType(tvi.Tag, List(Of String)).Where(Function(c) c IsNot Nothing)))
                 getTVItoDelete(tvi)
 
                 'need to read the file and rewrite without deleted KN.
@@ -441,6 +442,10 @@ Public Class frm_Main
                 parentNode = selectedNode
             End If
 
+
+            ' A root node has its empty triple Tag only after an import. Without it, a keynote
+            ' added under the root is given one here, so the new keynote gets an empty parent key.
+            If parentNode.Tag Is Nothing Then parentNode.Tag = New List(Of String) From {"", "", ""}
 
             Dim cnode As New TreeViewItem
             cnode.Header = NewKeyNote & " " & NewKeyNoteDesc
@@ -529,7 +534,7 @@ Public Class frm_Main
                     '---------------------------------------------------------------
                     If col.Count > 1 Then
                         keyNoteDescript = col(1)
-                        KN_GUID = col(2)
+                        If col.Count > 2 Then KN_GUID = col(2)
                     End If
                     ' need to check for level of keynote by
                     If keyNoteDescript = "" Then
@@ -587,7 +592,7 @@ line:
                 '---------------------------------------------------------------
                 If col.Count > 1 Then
                     keyNoteDescript = col(1)
-                    KN_GUID = col(2)
+                    If col.Count > 2 Then KN_GUID = col(2)
                 End If
 
                 If KN_GUID = selectedNode.Tag(0) Then
@@ -625,7 +630,7 @@ line:
         ' The pane is hidden for family documents and shown for project documents.
         If args.Document.IsFamilyDocument <> True Then
 
-            If args.CurrentActiveView.Document IsNot args.PreviousActiveView.Document Then
+            If args.PreviousActiveView Is Nothing OrElse args.CurrentActiveView.Document IsNot args.PreviousActiveView.Document Then
 
                 formdoc = args.CurrentActiveView.Document
 
@@ -719,9 +724,10 @@ line:
             End If
 
             ' Spaces in the folder become '*' so the path stays one token in the space-separated
-            ' argument string: GUID, user name, password, folder.
+            ' argument string: GUID, user name, password, folder. The password is quoted, so a
+            ' space in it does not split it.
             Dim tempPath As String = Path.GetDirectoryName(docKNPathLoc).Replace(" ", "*")
-            Dim Args As String = guid & " " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & tempPath
+            Dim Args As String = guid & " " & My.Settings.sUserName & " " & """" & My.Settings.sPassword & """" & " " & tempPath
 
             Dim connectorPath As String = My.Settings.sInstallFolder & SharedVars.revitVer
 
@@ -871,7 +877,7 @@ line:
                         '---------------------------------------------------------------
                         If col.Count > 1 Then
                             keyNoteDescript = txtFormater(col(1))
-                            KN_GUID = col(2)
+                            If col.Count > 2 Then KN_GUID = col(2)
                         End If
                         ' need to check for level of keynote by
                         If keyNoteDescript = "" Then
@@ -879,7 +885,7 @@ line:
                             ktag.Header = txtFormater(keyNoteStr)
                             Dim clauseInfo As List(Of String) = New List(Of String)
                             clauseInfo.Add(keyNoteStr)
-                            clauseInfo.Add(txtFormater(keyNoteDescript))
+                            clauseInfo.Add(keyNoteDescript)
                             clauseInfo.Add(KN_GUID)
                             ktag.Tag = clauseInfo
                             AddHandler ktag.Expanded, AddressOf cKNExpanded_click
@@ -1034,7 +1040,7 @@ line:
     End Sub
     ''' <summary>
     ''' Returns True whenever the clause GUID is still in the new export. A changed number also
-    ''' queues an "Update" group keyed like "A_4.5". A changed text only sets reloadKNFile. The
+    ''' queues an "Update" group keyed like "F10_4.5". A changed text only sets reloadKNFile. The
     ''' export is loaded from disk on every call, once per clause in the backup.
     ''' </summary>
     Private Function doesClauseStillExit(ByVal CL_GUID As String, ByVal CL_No As String, ByVal CL_Text As String) As Boolean
@@ -1067,7 +1073,7 @@ line:
                                 If CL_GUID = oneclause(0) Then
                                     If CL_No <> oneclause(1) Then
                                         clausestoBeUpdated.Add(CL_GUID)
-                                        clausestoBeUpdated.Add(oneLine(1) & "_4." & oneclause(1))
+                                        clausestoBeUpdated.Add(oneLine(1) & oneLine(2) & "_4." & oneclause(1))
                                         clausestoBeUpdated.Add("")
                                         clausestoBeUpdated.Add("Clause")
                                         clausestoBeUpdated.Add("Update")
@@ -1123,6 +1129,10 @@ line:
         Return False
     End Function
     Private Sub Page_Loaded_1(ByVal sender As Object, ByVal e As RoutedEventArgs)
+        ' Loaded is raised again each time the pane is shown, so the handlers are removed before
+        ' they are added and each stays attached once.
+        RemoveHandler formapp.ViewActivated, New EventHandler(Of Autodesk.Revit.UI.Events.ViewActivatedEventArgs)(AddressOf Application_ViewActivated)
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomainOnUnhandledException
         AddHandler formapp.ViewActivated, New EventHandler(Of Autodesk.Revit.UI.Events.ViewActivatedEventArgs)(AddressOf Application_ViewActivated)
         AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf CurrentDomainOnUnhandledException
         Try
@@ -1152,8 +1162,10 @@ line:
                 refreshSpecDoc(prguid, False)
             End If
 
-            ' Each kept line is written back with its description passed through txtFormater.
-            If customClausesToBeKept.Count > 0 Then
+            ' Each kept line is written back with its description passed through txtFormater. A
+            ' sync that did not rewrite the file, such as a failed connector run, leaves the marker
+            ' and the kept lines in it, so they are written back only when the marker is gone.
+            If customClausesToBeKept.Count > 0 AndAlso Not getallKNLines().Contains("#User Specific Keynotes") Then
                 Dim sWriter As StreamWriter = New StreamWriter(docKNPathLoc, True) 'APPEND TEXT
                 sWriter.WriteLine("#User Specific Keynotes")
                 sWriter.Close()
@@ -1172,7 +1184,7 @@ line:
 
                     If col.Count > 1 Then
                         keyNoteDescript = txtFormater(col(1))
-                        KN_GUID = col(2)
+                        If col.Count > 2 Then KN_GUID = col(2)
                     End If
                     ' need to check for level of keynote by
 
@@ -1182,7 +1194,7 @@ line:
                         ktag.Header = txtFormater(keyNoteStr)
                         Dim clauseInfo As List(Of String) = New List(Of String)
                         clauseInfo.Add(keyNoteStr)
-                        clauseInfo.Add(txtFormater(keyNoteDescript))
+                        clauseInfo.Add(keyNoteDescript)
                         clauseInfo.Add(KN_GUID)
                         ktag.Tag = clauseInfo
                         AddHandler ktag.Expanded, AddressOf cKNExpanded_click
@@ -1191,8 +1203,8 @@ line:
                         ktag.Items.Add(dummyTag)
 
                     End If
-                    sWriteCustomKN.WriteLine(col(0) & vbTab &
-                                               txtFormater(col(1)) & vbTab & col(2))
+                    If col.Count > 1 Then col(1) = keyNoteDescript
+                    sWriteCustomKN.WriteLine(Join(col, vbTab))
                     sWriteCustomKN.Close()
 
                 Next
@@ -1240,10 +1252,11 @@ line:
     End Sub
 
     ''' <summary>
-    ''' customClausesToBeKept is cleared at each marker, so it ends up holding only the lines after
-    ''' the last one.
+    ''' customClausesToBeKept is cleared first and at each marker, so it ends up holding only the
+    ''' lines after the last one, or none.
     ''' </summary>
     Private Sub getExistingCustKN()
+        customClausesToBeKept.Clear()
 
         If docKNPathLoc <> "" Then
             Dim boolRead As Boolean = False
@@ -1488,10 +1501,13 @@ line:
     End Function
     ''' <summary>
     ''' Returns the lines after the first "#User Specific Keynotes" marker, or none if the file has
-    ''' no marker.
+    ''' no marker or there is no file.
     ''' </summary>
     Private Function getallCustomKNLines() As List(Of String)
         Dim allKNLines As New List(Of String)
+        If docKNPathLoc = "" OrElse Not File.Exists(docKNPathLoc) Then
+            Return allKNLines
+        End If
         Dim oneLine As String
         Dim sReader As New StreamReader(docKNPathLoc)
         oneLine = sReader.ReadLine
