@@ -46,6 +46,10 @@ Public Class frm_reconcile
 
     End Sub
     Private Sub assignKeynotes()
+        ' Only the two command nodes (their own text) and keynote nodes (a keynote Tag) carry a
+        ' choice. The message under a duplicate work section has neither, so it assigns nothing
+        ' and the rows stay ticked.
+        If AdvTree_KNTree.SelectedNode.Tag Is Nothing AndAlso AdvTree_KNTree.SelectedNode.Text = "" Then Exit Sub
         Dim found = False
         For Each gr As DevComponents.DotNetBar.SuperGrid.GridRow In SuperGridControl1.PrimaryGrid.Rows
             If gr.Checked = True Then
