@@ -165,12 +165,14 @@ Public Class frm_updateReport
                     If bNewPage Then
 
 
-                        e.Graphics.DrawString("Customer Summary", New Font(DataGridView1.Font, FontStyle.Bold), Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - e.Graphics.MeasureString("Customer Summary", New Font(DataGridView1.Font, FontStyle.Bold), e.MarginBounds.Width).Height - 13)
+                        Using boldFont As New Font(DataGridView1.Font, FontStyle.Bold)
+                            e.Graphics.DrawString("Customer Summary", boldFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - e.Graphics.MeasureString("Customer Summary", boldFont, e.MarginBounds.Width).Height - 13)
 
 
-                        Dim strDate As String = DateTime.Now.ToLongDateString() + " " + DateTime.Now.ToShortTimeString()
+                            Dim strDate As String = DateTime.Now.ToLongDateString() + " " + DateTime.Now.ToShortTimeString()
 
-                        e.Graphics.DrawString(strDate, New Font(DataGridView1.Font, FontStyle.Bold), Brushes.Black, e.MarginBounds.Left + (e.MarginBounds.Width - e.Graphics.MeasureString(strDate, New Font(DataGridView1.Font, FontStyle.Bold), e.MarginBounds.Width).Width), e.MarginBounds.Top - e.Graphics.MeasureString("Customer Summary", New Font(New Font(DataGridView1.Font, FontStyle.Bold), FontStyle.Bold), e.MarginBounds.Width).Height - 13)
+                            e.Graphics.DrawString(strDate, boldFont, Brushes.Black, e.MarginBounds.Left + (e.MarginBounds.Width - e.Graphics.MeasureString(strDate, boldFont, e.MarginBounds.Width).Width), e.MarginBounds.Top - e.Graphics.MeasureString("Customer Summary", boldFont, e.MarginBounds.Width).Height - 13)
+                        End Using
 
 
 
@@ -179,11 +181,13 @@ Public Class frm_updateReport
                         For Each oColumn As DataGridViewColumn In DataGridView1.Columns
 
 
-                            e.Graphics.FillRectangle(New SolidBrush(Drawing.Color.LightGray), New Rectangle(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iHeaderHeight))
+                            e.Graphics.FillRectangle(Brushes.LightGray, New Rectangle(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iHeaderHeight))
 
                             e.Graphics.DrawRectangle(Pens.Black, New Rectangle(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iHeaderHeight))
 
-                            e.Graphics.DrawString(oColumn.HeaderText, oColumn.InheritedStyle.Font, New SolidBrush(oColumn.InheritedStyle.ForeColor), New RectangleF(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iHeaderHeight), strFormat)
+                            Using headerBrush As New SolidBrush(oColumn.InheritedStyle.ForeColor)
+                                e.Graphics.DrawString(oColumn.HeaderText, oColumn.InheritedStyle.Font, headerBrush, New RectangleF(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iHeaderHeight), strFormat)
+                            End Using
 
                             iCount += 1
 
@@ -203,7 +207,9 @@ Public Class frm_updateReport
                         ' Empty cells still get a border below.
                         If Not oCell.Value Is Nothing Then
 
-                            e.Graphics.DrawString(oCell.Value.ToString(), oCell.InheritedStyle.Font, New SolidBrush(oCell.InheritedStyle.ForeColor), New RectangleF(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iCellHeight), strFormat)
+                            Using cellBrush As New SolidBrush(oCell.InheritedStyle.ForeColor)
+                                e.Graphics.DrawString(oCell.Value.ToString(), oCell.InheritedStyle.Font, cellBrush, New RectangleF(arrColumnLefts(iCount), iTop, arrColumnWidths(iCount), iCellHeight), strFormat)
+                            End Using
 
                         End If
 
