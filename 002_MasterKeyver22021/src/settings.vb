@@ -14,7 +14,8 @@ Public Class settings
 
             Return Result.Succeeded
         Catch ex As Exception
-            Return Result.Cancelled
+            message = ex.Message
+            Return Result.Failed
         End Try
 
     End Function
