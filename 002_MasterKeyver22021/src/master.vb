@@ -61,8 +61,9 @@ Public Class ExtApp : Implements IExternalApplication
             Dim fnum As Integer = Convert.ToInt32(fname)
 
 
-            'Early in the year lets not delete lol
-            If fnum < dayvalue Then
+            ' The name holds only the day of the year, so a journal from an earlier year is found
+            ' by its last write instead.
+            If fnum < dayvalue OrElse Journalfile.LastWriteTime < Date.Today.AddDays(-7) Then
                 removeList.Add(Journalfile.FullName)
             End If
 
@@ -473,9 +474,9 @@ Public Class ExtApp : Implements IExternalApplication
             ' OnStartup.
             Dim tempFolder As String = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & SharedVars.RevitInstanceGUID.Replace(" ", "*")
 
-            ' If this throws (e.g. the folder was never created), the closing debug lines are
-            ' skipped and Failed is returned.
-            System.IO.Directory.Delete(tempFolder, True)
+            ' A start that found no connection never created the folder. If the delete throws,
+            ' the closing debug lines are skipped and Failed is returned.
+            If Directory.Exists(tempFolder) Then System.IO.Directory.Delete(tempFolder, True)
             SharedVars.debugSW = New StreamWriter(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) & "\mKEY\MKNdebug.txt", True)
             SharedVars.debugSW.WriteLine(My.Computer.Clock.LocalTime.TimeOfDay.ToString)
             SharedVars.debugSW.WriteLine("==============================================")
