@@ -184,6 +184,8 @@ Public Class IDropEvent
         End If
 
         timer2.Interval = timer_interval
+        ' A timer kept from an earlier call already has the handler; it is attached only once.
+        RemoveHandler timer2.Tick, AddressOf Timer2_Tick
         AddHandler timer2.Tick, AddressOf Timer2_Tick
         timer2.Start()
     End Sub
