@@ -61,7 +61,7 @@ Partial Public Class frm_mewMainUI
                 ' spaces become "*" to keep it in one piece; "C:\My Specs\kn.txt" is sent as
                 ' "C:\My*Specs".
                 KN = KN.Replace(" ", "*")
-                f = "Doc " & My.Settings.sUserName & " " & My.Settings.sPassword & " " & KN
+                f = "Doc " & My.Settings.sUserName & " " & """" & My.Settings.sPassword & """" & " " & KN
                 Dim startInfo As New ProcessStartInfo(exe & "\SelneTix.exe", f)
                 startInfo.UseShellExecute = False
                 startInfo.CreateNoWindow = True
