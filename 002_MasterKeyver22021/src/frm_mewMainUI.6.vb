@@ -207,12 +207,12 @@ NextLine:
         Next
 
         ' This runs at the end of every call, recursive ones included, so the user keynote node
-        ' always ends up holding only this one message item. UserKNNode is typed Object, so Items
+        ' always ends up holding only this one message item. UserKNNode is typed Object, so Nodes
         ' is resolved at run time.
-        UserKNNode.items.clear()
-        Dim t = New System.Windows.Controls.TreeViewItem()
-        t.Header = "Search not available for user keynotes yet!"
-        UserKNNode.items.add(t)
+        UserKNNode.Nodes.Clear()
+        Dim t = New DevComponents.AdvTree.Node()
+        t.Text = "Search not available for user keynotes yet!"
+        UserKNNode.Nodes.Add(t)
     End Sub
     Private Sub AdvTree1_BeforeExpand(sender As Object, e As DevComponents.AdvTree.AdvTreeNodeCancelEventArgs)
         WebBrowser1.Dock = DockStyle.Fill
@@ -268,9 +268,6 @@ NextLine:
                     End If
                 End If
 
-                'LoadKeynote
-                Me.AdvTree_KNTree.Nodes.Clear()
-                Me.AdvTree_SpecList.Nodes.Clear()
                 ' formdoc must be set. If it is not, the failure aborts the tick silently.
                 Dim ktbl As Autodesk.Revit.DB.KeynoteTable = Autodesk.Revit.DB.KeynoteTable.GetKeynoteTable(formdoc)
                 Dim ertbl As Autodesk.Revit.DB.ExternalResourceReference = ktbl.GetExternalResourceReference(Autodesk.Revit.DB.ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
@@ -283,6 +280,9 @@ NextLine:
                 End If
 
                 If frm_Ini = False Then
+                    'LoadKeynote
+                    Me.AdvTree_KNTree.Nodes.Clear()
+                    Me.AdvTree_SpecList.Nodes.Clear()
                     ' Only paths with this prefix get a tree. Any other path just gets the
                     ' unassigned label.
                     If ertbl.InSessionPath.StartsWith("MasterKey 2016://") Then
