@@ -27,12 +27,12 @@ Partial Public Class frm_mewMainUI
         Else
             tBox = MaskedTextBoxAdv1
             searchTerm = tBox.Text
-            ' The Contains test ignores case, but Replace is case-sensitive. Only the lower-case
-            ' and proper-case forms of the term get wrapped, so a match in any other casing passes
-            ' the test and stays unmarked.
+            ' The Contains test ignores case, but Replace is case-sensitive. Only the lower-case,
+            ' upper-case and proper-case forms of the term get wrapped, so a match in any other
+            ' casing passes the test and stays unmarked.
             If cNode.Cells(1).Text.ToLower.Contains(searchTerm.ToLower) Then
                 cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchTerm.ToLower, "<font color='red'><b><i>" & searchTerm.ToLower & "</i></b></font>")
-                cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchTerm.ToLower, "<font color='red'><b><i>" & searchTerm.ToLower & "</i></b></font>")
+                cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(searchTerm.ToUpper, "<font color='red'><b><i>" & searchTerm.ToUpper & "</i></b></font>")
                 cNode.Cells(1).Text = cNode.Cells(1).Text.Replace(StrConv(searchTerm.ToLower, VbStrConv.ProperCase), "<font color='red'><b><i>" & StrConv(searchTerm.ToLower, VbStrConv.ProperCase) & "</i></b></font>")
             End If
 
@@ -40,7 +40,7 @@ Partial Public Class frm_mewMainUI
                 ' The text column is matched against the txtFormater form of the term, not the raw
                 ' input.
                 cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchTerm), "<font color='red'><b><i>" & SharedCode.txtFormater(searchTerm) & "</i></b></font>")
-                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchTerm), "<font color='red'><b><i>" & SharedCode.txtFormater(searchTerm) & "</i></b></font>")
+                cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(SharedCode.txtFormater(searchTerm).ToUpper, "<font color='red'><b><i>" & SharedCode.txtFormater(searchTerm).ToUpper & "</i></b></font>")
                 cNode.Cells(2).Text = cNode.Cells(2).Text.Replace(StrConv(SharedCode.txtFormater(searchTerm), VbStrConv.ProperCase), "<font color='red'><b><i>" & StrConv(SharedCode.txtFormater(searchTerm), VbStrConv.ProperCase) & "</i></b></font>")
             End If
         End If
@@ -225,7 +225,7 @@ Partial Public Class frm_mewMainUI
             ' because the placement runs later in Revit's API context and reads them from there.
             SharedVars.SharedDroppedKeyValue = sNode.Name
             SharedVars.SharedDroppedGUIDValue = sNode.Tag
-            SharedVars.SharedDroppedWS_GUIDValue = pNode.Tag
+            SharedVars.SharedDroppedWS_GUIDValue = If(pNode Is Nothing, "", pNode.Tag)
             SharedVars.handlerPlaceKeynote.selNode = sNode
             SharedVars.handlerPlaceKeynote.pNode = pNode
             SharedVars.handlerPlaceKeynote.editMode = False
@@ -240,7 +240,7 @@ Partial Public Class frm_mewMainUI
             Dim pNode As Node = sNode.Parent
             SharedVars.SharedDroppedKeyValue = sNode.Name
             SharedVars.SharedDroppedGUIDValue = sNode.Tag
-            SharedVars.SharedDroppedWS_GUIDValue = pNode.Tag
+            SharedVars.SharedDroppedWS_GUIDValue = If(pNode Is Nothing, "", pNode.Tag)
             SharedVars.handlerPlaceKeynote.selNode = sNode
             SharedVars.handlerPlaceKeynote.pNode = pNode
             SharedVars.handlerPlaceKeynote.editMode = True
