@@ -127,9 +127,13 @@ Public Class PaneTests
             Assert.StartsWith("<font color='silver'>", dup.Cells(1).Text)
         Next
 
-        ' After a failed reload the duplicate is compared with the model's keynote table and
-        ' shown with its status.
-        Dim doc As New Document()
+        ' After a failed reload each entry is looked up by key in the model's keynote table: the
+        ' clause F10_4.120 is there with its text and stays as it was; the duplicate is not and
+        ' shows its status.
+        Dim model As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".xml")
+        File.WriteAllText(model, "<Model><KeynoteTable><Entry key=""F10_4.120"" text=""Bolted connections""/></KeynoteTable></Model>")
+        Dim doc As Document = Document.Open(model)
+        File.Delete(model)
         UIApplication.SetActiveDocument(doc)
         SharedVars.formapp = New UIApplication(New Autodesk.Revit.ApplicationServices.Application())
         SharedVars.wasReloadSucessfull = False
@@ -138,6 +142,8 @@ Public Class PaneTests
         info = pane.SuperTooltip1.GetSuperTooltip(CType(f20.Tag, cl_kn_NextGenDoc).superToolTipProv)
         Assert.EndsWith("   Status: Out of Sync", info.FooterText)
         Assert.Contains("#FC973D", f20.Cells(1).Text)
+        Root("F10").Expand()
+        Assert.Equal("F10_4.120", Root("F10").Nodes(0).Cells(1).Text)
     End Sub
 
     <Fact>
@@ -311,5 +317,37 @@ Public Class PaneTests
         doc.IsWorkshared = False
         setBackColour.Invoke(pane, Nothing)
         Assert.False(pane.Btn_Linked.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub X4_LegacyKeynoteFile_FileReleasedOnError_TwoColumnLinesSkipped()
+        Dim folder As String = SpecServiceFixture.NewTempFolder()
+        Dim kn As String = Path.Combine(folder, "kn.txt")
+        File.WriteAllText(kn, "#Dortedex Specific Keynotes" & vbLf)
+        Dim savedKN As String = SharedVars.docKNPathLoc
+        Try
+            ' Reading the file fails (its spec export is missing): the error is reported and the
+            ' file is released.
+            SharedVars.docKNPathLoc = kn
+            TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok)
+            pane.refreshKBPallette()
+            Assert.Contains("calnonorSpecexport.xml", TaskDialog.LastShown.MainContent)
+            File.WriteAllText(kn, "")
+
+            ' A user keynote line with a number and a title only is not a child; the others are.
+            Dim lines = CType(GetType(frm_mewMainUI).GetField("allKNLines", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(pane), List(Of String))
+            lines.AddRange({"PK3" & vbTab & "Third" & vbTab & "PK", "PK2" & vbTab & "Top note", "PK1" & vbTab & "First" & vbTab & "PK"})
+            Dim pk As New Node With {.Tag = New List(Of String) From {"PK"}}
+            TaskDialog.LastShown = Nothing
+            TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok)
+            GetType(frm_mewMainUI).GetMethod("cKNExpanded_click", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(pane, {pk, Nothing})
+            Assert.Null(TaskDialog.LastShown)
+            Assert.Equal("PK1 First,PK3 Third", String.Join(",", pk.Nodes.Cast(Of Node)().Select(Function(n) n.Text)))
+        Finally
+            TaskDialog.TestAnswers.Clear()
+            TaskDialog.LastShown = Nothing
+            SharedVars.docKNPathLoc = savedKN
+            Directory.Delete(folder, True)
+        End Try
     End Sub
 End Class

@@ -164,9 +164,8 @@ Partial Public Class frm_mewMainUI
             ' These shared values are set before Execute and DoDragDrop run.
             SharedVars.SharedDroppedKeyValue = tnode.Name
             SharedVars.SharedDroppedGUIDValue = tnode.Tag
-            ' The node must have a parent; its Tag is read without a check, so a top-level node
-            ' throws here.
-            SharedVars.SharedDroppedWS_GUIDValue = pnode.Tag
+            ' A top-level node has no parent, and gets an empty value.
+            SharedVars.SharedDroppedWS_GUIDValue = If(pnode Is Nothing, "", pnode.Tag)
 
             'Fire drop event.
             dropHandler.Execute(SharedVars.formapp.ActiveUIDocument, tnode)
@@ -198,15 +197,15 @@ Partial Public Class frm_mewMainUI
         selectedNode.Nodes.Clear()
         Try
             For Each ln In allKNLines
-                ' Lines are tab-separated as number, title, tag; a line with exactly two fields
-                ' throws at oneLine(2), which ends the loop through the catch and skips the sort.
+                ' Lines are tab-separated as number, title, tag; a line with only two fields has
+                ' no tag.
                 Dim oneLine = Split(ln, vbTab)
                 Dim num As String = oneLine(0)
                 Dim title As String = Nothing
                 Dim tag As String = Nothing
                 If oneLine.Count > 1 Then
                     title = oneLine(1)
-                    tag = oneLine(2)
+                    If oneLine.Count > 2 Then tag = oneLine(2)
                 End If
                 ' Tag(0) is read late-bound; for nodes built here it is the clause number, so a
                 ' clause's children are the lines whose third field equals that number.
