@@ -312,4 +312,46 @@ Public Class PaneTests
         setBackColour.Invoke(pane, Nothing)
         Assert.False(pane.Btn_Linked.Visible)
     End Sub
+
+    ' P19 from the keynote context menu. With no keynote selected the menu stays shut. A delete
+    ' runs the upload on BackgroundWorker1; here its DoWork cannot even load (it names the WPF-bound
+    ' ExtEvent), so the run ends with an error, which is reported, and the pane is set back to ready.
+    <Fact>
+    Public Sub P19_DeleteKeynote_MenuNeedsSelection_FailedUploadReportedAndPaneReset()
+        LoadSpec()
+        ClickTab("SuperTabItem2")
+        pane.AdvTree_KNTree.SelectedNode = Nothing
+        pane.CMS_KeynoteOP.Show(pane.AdvTree_KNTree, New System.Drawing.Point(5, 5))
+        Assert.False(pane.CMS_KeynoteOP.Visible)
+
+        Dim f10 As Node = Root("F10")
+        f10.Expand()
+        f10.Nodes(0).Expand()
+        pane.AdvTree_KNTree.SelectedNode = f10.Nodes(0).Nodes(0)
+        Dim s = Settings()
+        Dim probe = s("sConnectionProbeUrl")
+        Try
+            s("sConnectionProbeUrl") = "http://127.0.0.1:" & service.Port & "/"
+            SharedVars.internetConnectionDialogClicked = True
+            ' one answer for the upload, one for the keynote table reload it starts
+            TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok) : TaskDialog.TestAnswers.Enqueue(TaskDialogResult.Ok)
+            TaskDialog.LastShown = Nothing
+            ' A modal form keeps this thread's messages going until both runs have ended.
+            Dim wait As New Form With {.ShowInTaskbar = False}
+            Dim tm As New System.Windows.Forms.Timer With {.Interval = 50}
+            Dim until As DateTime = DateTime.Now.AddSeconds(20)
+            AddHandler tm.Tick, Sub()
+                                    If (TaskDialog.TestAnswers.Count = 0 AndAlso Not pane.BackgroundWorker1.IsBusy) OrElse DateTime.Now > until Then wait.Close()
+                                End Sub
+            AddHandler wait.Shown, Sub() pane.DeleteToolStripMenuItem.PerformClick()
+            tm.Start()
+            wait.ShowDialog()
+            tm.Stop()
+            Assert.Equal("MasterKey Ready…", pane.ProgressBarX1.Text)
+            Assert.Equal("Error Report", TaskDialog.LastShown.Title)
+        Finally
+            s("sConnectionProbeUrl") = probe
+            TaskDialog.TestAnswers.Clear()
+        End Try
+    End Sub
 End Class

@@ -344,9 +344,11 @@ Partial Public Class frm_mewMainUI
 
     Private Sub CMS_KeynoteOP_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles CMS_KeynoteOP.Opening
         Dim curentNode = AdvTree_KNTree.SelectedNode
+        ' Every action needs a selected keynote, so without one the menu stays shut.
+        If curentNode Is Nothing Then e.Cancel = True : Exit Sub
         Try
             ' Nodes whose number cell starts with the #FC973D font tag are read-only, so all three
-            ' actions are disabled. The Try also absorbs a missing selection or a missing cell 1.
+            ' actions are disabled. The Try also absorbs a missing cell 1.
             If curentNode.Cells(1).Text.StartsWith("<font color=" & Chr(34) & "#FC973D") Then
                 ReinstateToolStripMenuItem.Enabled = False
                 DeleteToolStripMenuItem.Enabled = False

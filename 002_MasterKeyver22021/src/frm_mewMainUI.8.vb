@@ -365,7 +365,10 @@ Partial Public Class frm_mewMainUI
         If SharedVars.suppressKill = False Then
             SharedCode.killSuppressProcess()
         End If
-        If Not e.Result Is Nothing Then
+        If e.Error IsNot Nothing Then
+            ' A job that threw has no Result to read.
+            errorReport(e.Error)
+        ElseIf Not e.Result Is Nothing Then
 
             ' Index 0 holds the message and index 1 the title.
             Dim theArray() As String = Split(e.Result, "|")
