@@ -133,7 +133,7 @@ Partial Public Class frm_mewMainUI
                         End If
                         Dim PGUIDStr As String = ""
                         SharedCode.readPGUIDData(PGUIDStr)
-                        LabelX1.Text = PGUIDStr
+                        Me.Invoke(New MethodInvoker(Sub() LabelX1.Text = PGUIDStr))
 
                         ' The resource change runs only after a successful reload. PGUIDStr from
                         ' readPGUIDData is passed as the project name.
@@ -152,7 +152,7 @@ Partial Public Class frm_mewMainUI
                                 waitCount += 1
                             End While
                         End If
-                        setBackColour()
+                        Me.Invoke(New MethodInvoker(AddressOf setBackColour))
 
                         'Reconcile elements
                         progressMessageTxt = "Reconciling Revit Elements."
@@ -170,6 +170,7 @@ Partial Public Class frm_mewMainUI
                         End While
                     Catch ex As Exception
                         MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
+                        e.Result = ex.Message & "|MasterKey Error"
                     End Try
 
                     'Refresh local keynote table
@@ -328,8 +329,8 @@ Partial Public Class frm_mewMainUI
                             Dim cbiNode1 As Node = tictBoxNode
                             ' Collapsing and then expanding makes the node redraw its children
                             ' from the updated data.
-                            cbiNode1.Collapse()
-                            cbiNode1.Expand()
+                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Collapse()))
+                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Expand()))
                         End If
                     End If
 
@@ -384,9 +385,11 @@ Partial Public Class frm_mewMainUI
             ProgressBarX1.Text = "Keynote Sucessfully uploaded"
         ElseIf BGWType = 1 Then
 
-            ' After linking a project, the view moves to the second tab.
-            SuperTabControl1.SelectedTab = SuperTabItem2
-            tab2Click(False, True)
+            ' After linking a project, the view moves to the second tab; a failed link stays.
+            If e.Error Is Nothing AndAlso e.Result Is Nothing Then
+                SuperTabControl1.SelectedTab = SuperTabItem2
+                tab2Click(False, True)
+            End If
         ElseIf BGWType = 2 Then
             ' The OutofSync.txt marker in the instance temp folder flags a failed sync. It is
             ' deleted once read, so it is acted on only once.
