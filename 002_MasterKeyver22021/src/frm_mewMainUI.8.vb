@@ -260,11 +260,11 @@ Partial Public Class frm_mewMainUI
                                             'Check whether the kn_NextGenDoc already holds the keynote
                                             Dim lockedKeynoteList As IEnumerable(Of cl_kn_NextGenDoc) =
                                                 From qNxtNode In SharedVars.kn_NextGenDoc
-                                                Where qNxtNode.KeynoteParant = editedKN.KeynoteNo
+                                                Where qNxtNode.KeynoteGUID = editedKN.KeynoteGUID
                                                 Select qNxtNode
-                                            ' If entries with this parent already exist, only the
-                                            ' one with the edited GUID gets its deleted flag
-                                            ' updated, and nothing is added.
+                                            ' If the edited keynote's GUID is already there, that
+                                            ' entry gets its deleted flag updated, and nothing is
+                                            ' added.
                                             If lockedKeynoteList.Count > 0 Then
                                                 For Each nextGenNode As cl_kn_NextGenDoc In lockedKeynoteList
                                                     If nextGenNode.KeynoteGUID = editedKN.KeynoteGUID Then
