@@ -92,17 +92,17 @@ Partial Public Class frm_mewMainUI
                 Dim SpecEKN As New List(Of String)
                 Dim EditKNForm As New frm_editKN
                 Dim editBuildKNNum As String = e.Cell.Parent.Cells(1).Text.Replace("<font color='blue'>", "")
-                editBuildKNNum = e.Cell.Parent.Cells(1).Text.Replace("<FONT COLOR='BLUE'>", "")
-                editBuildKNNum = e.Cell.Parent.Cells(1).Text.Replace("<font color=""#FC973D"">", "")
-                editBuildKNNum = e.Cell.Parent.Cells(1).Text.Replace("<FONT COLOR=""#FC973D"">", "")
+                editBuildKNNum = editBuildKNNum.Replace("<FONT COLOR='BLUE'>", "")
+                editBuildKNNum = editBuildKNNum.Replace("<font color=""#FC973D"">", "")
+                editBuildKNNum = editBuildKNNum.Replace("<FONT COLOR=""#FC973D"">", "")
                 editBuildKNNum = editBuildKNNum.Replace("</font>", "")
                 editBuildKNNum = editBuildKNNum.Replace("</FONT>", "")
 
                 Dim editBuildKNTxt As String = e.Cell.Parent.Cells(2).Text.Replace("<font color='blue'> - ", "")
 
-                editBuildKNTxt = e.Cell.Parent.Cells(2).Text.Replace("<FONT COLOR='BLUE'> - ", "")
-                editBuildKNTxt = e.Cell.Parent.Cells(2).Text.Replace("<font color=""#FC973D""> - ", "")
-                editBuildKNTxt = e.Cell.Parent.Cells(2).Text.Replace("<FONT COLOR=""#FC973D""> - ", "")
+                editBuildKNTxt = editBuildKNTxt.Replace("<FONT COLOR='BLUE'> - ", "")
+                editBuildKNTxt = editBuildKNTxt.Replace("<font color=""#FC973D""> - ", "")
+                editBuildKNTxt = editBuildKNTxt.Replace("<FONT COLOR=""#FC973D""> - ", "")
                 editBuildKNTxt = editBuildKNTxt.Replace("</font>", "")
                 editBuildKNTxt = editBuildKNTxt.Replace("</FONT>", "")
 
