@@ -264,9 +264,9 @@ Partial Public Class frm_mewMainUI
 
         If Not result Is Nothing Then
             ' editKN returns "number*text", for example "A12*Concrete slab" gives "A12" and
-            ' "Concrete slab". A result with no "*" makes parts(1) throw, and anything after a
-            ' second "*" is dropped.
-            Dim parts() As String = Split(result, "*")
+            ' "Concrete slab". A result with no "*" makes parts(1) throw; a further "*" stays in
+            ' the text.
+            Dim parts() As String = Split(result, "*", 2)
 
             Dim newNumCell As String = parts(0)
             Dim newFeetCell As String = parts(1)

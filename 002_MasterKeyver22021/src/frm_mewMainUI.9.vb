@@ -116,8 +116,8 @@ Partial Public Class frm_mewMainUI
                 If newSpecEKN Is Nothing = False Then
                     ' The dialog returns "number*text", and the text part may be missing. For
                     ' example, "A12" gives number A12 and empty text, and "A12*Brick*wall" gives
-                    ' text "Brick".
-                    Dim nKNS As String() = Split(newSpecEKN, "*")
+                    ' text "Brick*wall".
+                    Dim nKNS As String() = Split(newSpecEKN, "*", 2)
                     Dim NKNNum As String = nKNS(0)
                     Dim NKNtxt As String = ""
                     Try
@@ -199,7 +199,7 @@ Partial Public Class frm_mewMainUI
                     Dim AddeKN As New frm_editKN
                     Dim newSpecEKN As String = AddeKN.editKN(Nothing, Nothing, SpecEKN, "Add Specification Keynote", False, True)
                     If newSpecEKN Is Nothing = False Then
-                        Dim nKNS As String() = Split(newSpecEKN, "*")
+                        Dim nKNS As String() = Split(newSpecEKN, "*", 2)
                         Dim NKNNum As String = nKNS(0)
                         Dim NKNtxt As String = ""
                         Try
