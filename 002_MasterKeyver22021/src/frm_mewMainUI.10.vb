@@ -70,12 +70,14 @@ Partial Public Class frm_mewMainUI
 
     Private Sub TestExportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TestExportToolStripMenuItem.Click
         MsgBox("here")
+        Dim client As MKSvr.SpecDocExportClient = Nothing
         Try
-            Dim client As New MKSvr.SpecDocExportClient()
+            client = New MKSvr.SpecDocExportClient()
             Dim docLst As XElement = client.GetSpecDocList("test.user@mail.example", "PASSWORD_PLACEHOLDER", "", "1", "MKVerNo1", "RevitVerNo1", "WinVerNo1")
             docLst.Save("c:\temp\MKProjLst.xml")
             client.Close()
         Catch ex As Exception
+            If client IsNot Nothing Then client.Abort()
 
             MsgBox(ex.Message.ToString)
             MsgBox(ex.StackTrace.ToString)
