@@ -70,12 +70,14 @@ Partial Public Class frm_mewMainUI
 
     Private Sub TestExportToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TestExportToolStripMenuItem.Click
         MsgBox("here")
+        Dim client As MKSvr.SpecDocExportClient = Nothing
         Try
-            Dim client As New MKSvr.SpecDocExportClient()
+            client = New MKSvr.SpecDocExportClient()
             Dim docLst As XElement = client.GetSpecDocList("test.user@mail.example", "PASSWORD_PLACEHOLDER", "", "1", "MKVerNo1", "RevitVerNo1", "WinVerNo1")
             docLst.Save("c:\temp\MKProjLst.xml")
             client.Close()
         Catch ex As Exception
+            If client IsNot Nothing Then client.Abort()
 
             MsgBox(ex.Message.ToString)
             MsgBox(ex.StackTrace.ToString)
@@ -264,9 +266,9 @@ Partial Public Class frm_mewMainUI
 
         If Not result Is Nothing Then
             ' editKN returns "number*text", for example "A12*Concrete slab" gives "A12" and
-            ' "Concrete slab". A result with no "*" makes parts(1) throw, and anything after a
-            ' second "*" is dropped.
-            Dim parts() As String = Split(result, "*")
+            ' "Concrete slab". A result with no "*" makes parts(1) throw; a further "*" stays in
+            ' the text.
+            Dim parts() As String = Split(result, "*", 2)
 
             Dim newNumCell As String = parts(0)
             Dim newFeetCell As String = parts(1)
@@ -344,9 +346,11 @@ Partial Public Class frm_mewMainUI
 
     Private Sub CMS_KeynoteOP_Opening(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles CMS_KeynoteOP.Opening
         Dim curentNode = AdvTree_KNTree.SelectedNode
+        ' Every action needs a selected keynote, so without one the menu stays shut.
+        If curentNode Is Nothing Then e.Cancel = True : Exit Sub
         Try
             ' Nodes whose number cell starts with the #FC973D font tag are read-only, so all three
-            ' actions are disabled. The Try also absorbs a missing selection or a missing cell 1.
+            ' actions are disabled. The Try also absorbs a missing cell 1.
             If curentNode.Cells(1).Text.StartsWith("<font color=" & Chr(34) & "#FC973D") Then
                 ReinstateToolStripMenuItem.Enabled = False
                 DeleteToolStripMenuItem.Enabled = False
