@@ -75,7 +75,7 @@ Public Class MailTests
     End Sub
 
     <Fact>
-    Public Sub StarInTypedTextGivesTheFixedSender()
+    Public Sub StarInTypedTextOrEmptyAddressGivesTheFixedSender()
         Dim boxes As New List(Of String)
         Dim mails = ReportByMail("Jane*Doe", "jane@example.org", boxes)
         Assert.Single(mails)
@@ -83,12 +83,9 @@ Public Class MailTests
         Assert.Equal("Masterspec to Revit Connector Error Report", Header(mails(0), "Subject"))
         Assert.Contains(vbLf & "Jane : Doe" & vbLf, Body(mails(0)))
         Assert.Equal({"email sent sucessfully"}, boxes)
-    End Sub
-
-    <Fact>
-    Public Sub EmptyTypedAddressGivesTheFixedSender()
-        Dim boxes As New List(Of String)
-        Dim mails = ReportByMail("Jane Doe", "", boxes)
+        ' An empty address also keeps the fixed sender; the name still reaches the subject.
+        boxes.Clear()
+        mails = ReportByMail("Jane Doe", "", boxes)
         Assert.Single(mails)
         Assert.Equal("support@connector.example", Header(mails(0), "From"))
         Assert.Equal("Masterspec to Revit Connector Error Report - Jane Doe", Header(mails(0), "Subject"))

@@ -30,147 +30,148 @@ Partial Public Class frm_mewMainUI
 #Region "Place Holder.."
 
     Public Sub refreshKBPallette()
+        Dim objReader As StreamReader = Nothing
         Try
 
             If SharedVars.docKNPathLoc <> "" Then
                 If File.Exists(SharedVars.docKNPathLoc) Then
 
 
-                    Using objReader As New StreamReader(SharedVars.docKNPathLoc)
-                        Dim ln As String
-                        Dim ssUser As Boolean = False
-                        ln = objReader.ReadLine()
+                    objReader = New StreamReader(SharedVars.docKNPathLoc)
+                    Dim ln As String
+                    Dim ssUser As Boolean = False
+                    ln = objReader.ReadLine()
 
-                        Do Until ln Is Nothing
-                            If ln = "#Dortedex Specific Keynotes" Then
-                                Dim xDoc As New System.Xml.XmlDocument
-                                ' The spec export must sit in the same folder as the keynote file, and
-                                ' it is read only when the Dortedex header line is reached.
-                                xDoc.Load(System.IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\calnonorSpecexport.xml")
-                                Dim wsNodes = xDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
-                                ' The tree is cleared here rather than at the start, so it is rebuilt
-                                ' only if the header line exists.
-                                AdvTree_KNTree.Nodes.Clear()
+                    Do Until ln Is Nothing
+                        If ln = "#Dortedex Specific Keynotes" Then
+                            Dim xDoc As New System.Xml.XmlDocument
+                            ' The spec export must sit in the same folder as the keynote file, and
+                            ' it is read only when the Dortedex header line is reached.
+                            xDoc.Load(System.IO.Path.GetDirectoryName(SharedVars.docKNPathLoc) & "\calnonorSpecexport.xml")
+                            Dim wsNodes = xDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
+                            ' The tree is cleared here rather than at the start, so it is rebuilt
+                            ' only if the header line exists.
+                            AdvTree_KNTree.Nodes.Clear()
 
-                                Dim masterKNNodeTmp As New Node
-                                masterKNNodeTmp.Text = "MasterKeyver2 Keynotes"
-                                masterKNNodeTmp.ContextMenu = CMS_MSRMCMenu
-                                masterKNNodeTmp.Style = nodeStyleBold()
-                                AdvTree_KNTree.Nodes.Add(masterKNNodeTmp)
-                                masterKNNode = masterKNNodeTmp
+                            Dim masterKNNodeTmp As New Node
+                            masterKNNodeTmp.Text = "MasterKeyver2 Keynotes"
+                            masterKNNodeTmp.ContextMenu = CMS_MSRMCMenu
+                            masterKNNodeTmp.Style = nodeStyleBold()
+                            AdvTree_KNTree.Nodes.Add(masterKNNodeTmp)
+                            masterKNNode = masterKNNodeTmp
 
-                                For Each worksection As System.Xml.XmlNode In wsNodes
-                                    For Each nd As System.Xml.XmlNode In worksection.ChildNodes
-                                        Dim childvals As New List(Of String)
-                                        ' Every child must be an XML element, because a text or
-                                        ' comment child fails the cast to XmlElement.
-                                        For Each valueNode As System.Xml.XmlElement In nd.ChildNodes
-                                            childvals.Add(valueNode.InnerText)
-                                        Next
+                            For Each worksection As System.Xml.XmlNode In wsNodes
+                                For Each nd As System.Xml.XmlNode In worksection.ChildNodes
+                                    Dim childvals As New List(Of String)
+                                    ' Every child must be an XML element, because a text or
+                                    ' comment child fails the cast to XmlElement.
+                                    For Each valueNode As System.Xml.XmlElement In nd.ChildNodes
+                                        childvals.Add(valueNode.InnerText)
+                                    Next
 
-                                        Dim nodeTmp As New Node
-                                        With nodeTmp
-                                            .ContextMenu = CMS_MSRMCMenu
-                                            ' Work-section number is child values 1 and 2 joined with
-                                            ' no separator, and the text is value 3, so each
-                                            ' work-section needs at least four children in that order
-                                            ' or the outer Catch reports it and the tree stays half
-                                            ' built.
-                                            .Text = childvals(1) & childvals(2) & " - " & childvals(3)
-                                            .Tag = childvals(1) & childvals(2)
-                                        End With
-                                        masterKNNodeTmp.Nodes.Add(nodeTmp)
-                                        For Each secnds As System.Xml.XmlNode In nd.ChildNodes
-                                            'Clauses
-                                            If secnds.Name = "Clauses" Then
-                                                For Each clausenode As System.Xml.XmlNode In secnds.ChildNodes
-                                                    Dim clausedata As New List(Of String)
-                                                    For Each valueNode As System.Xml.XmlElement In clausenode.ChildNodes
-                                                        clausedata.Add(valueNode.InnerText)
-                                                    Next
-
-                                                    Dim clausenodeTmp As New Node
-                                                    With clausenodeTmp
-                                                        .ContextMenu = CMS_MSRMCMenu
-                                                        ' Clause numbers are shown with a "4." prefix, so
-                                                        ' clausedata(1) = "12" displays as "4.12".
-                                                        .Text = "4." & clausedata(1) & " " & clausedata(2)
-                                                        Dim keynoteNumberSec As New List(Of String)
-                                                        keynoteNumberSec.Add(childvals(0)) 'workSection
-                                                        keynoteNumberSec.Add(clausedata(0)) ' Pharagraph
-                                                        keynoteNumberSec.Add("4." & clausedata(1))
-                                                        ' Tag is [work-section value 0, clause value 0, "4."
-                                                        ' plus clause value 1], which is the shape
-                                                        ' clauseNodeMouseDown receives.
-                                                        .Tag = keynoteNumberSec
-                                                        AddHandler .NodeMouseDown, AddressOf clauseNodeMouseDown
-                                                    End With
-                                                    nodeTmp.Nodes.Add(clausenodeTmp)
+                                    Dim nodeTmp As New Node
+                                    With nodeTmp
+                                        .ContextMenu = CMS_MSRMCMenu
+                                        ' Work-section number is child values 1 and 2 joined with
+                                        ' no separator, and the text is value 3, so each
+                                        ' work-section needs at least four children in that order
+                                        ' or the outer Catch reports it and the tree stays half
+                                        ' built.
+                                        .Text = childvals(1) & childvals(2) & " - " & childvals(3)
+                                        .Tag = childvals(1) & childvals(2)
+                                    End With
+                                    masterKNNodeTmp.Nodes.Add(nodeTmp)
+                                    For Each secnds As System.Xml.XmlNode In nd.ChildNodes
+                                        'Clauses
+                                        If secnds.Name = "Clauses" Then
+                                            For Each clausenode As System.Xml.XmlNode In secnds.ChildNodes
+                                                Dim clausedata As New List(Of String)
+                                                For Each valueNode As System.Xml.XmlElement In clausenode.ChildNodes
+                                                    clausedata.Add(valueNode.InnerText)
                                                 Next
-                                            End If
-                                        Next
+
+                                                Dim clausenodeTmp As New Node
+                                                With clausenodeTmp
+                                                    .ContextMenu = CMS_MSRMCMenu
+                                                    ' Clause numbers are shown with a "4." prefix, so
+                                                    ' clausedata(1) = "12" displays as "4.12".
+                                                    .Text = "4." & clausedata(1) & " " & clausedata(2)
+                                                    Dim keynoteNumberSec As New List(Of String)
+                                                    keynoteNumberSec.Add(childvals(0)) 'workSection
+                                                    keynoteNumberSec.Add(clausedata(0)) ' Pharagraph
+                                                    keynoteNumberSec.Add("4." & clausedata(1))
+                                                    ' Tag is [work-section value 0, clause value 0, "4."
+                                                    ' plus clause value 1], which is the shape
+                                                    ' clauseNodeMouseDown receives.
+                                                    .Tag = keynoteNumberSec
+                                                    AddHandler .NodeMouseDown, AddressOf clauseNodeMouseDown
+                                                End With
+                                                nodeTmp.Nodes.Add(clausenodeTmp)
+                                            Next
+                                        End If
                                     Next
                                 Next
+                            Next
 
-                                Dim userKNNodeTmp As New Node
-                                userKNNodeTmp.Text = "Project Keynotes"
-                                userKNNodeTmp.Style = nodeStyleBold()
-                                UserKNNode = userKNNodeTmp
-                                AdvTree_KNTree.Nodes.Add(Me.UserKNNode)
-                            End If
+                            Dim userKNNodeTmp As New Node
+                            userKNNodeTmp.Text = "Project Keynotes"
+                            userKNNodeTmp.Style = nodeStyleBold()
+                            UserKNNode = userKNNodeTmp
+                            AdvTree_KNTree.Nodes.Add(Me.UserKNNode)
+                        End If
 
-                            ' ssUser is set after this check, so the "#User Specific Keynotes" line
-                            ' itself is never treated as a keynote and only later lines are.
-                            If ssUser = True Then
-                                If ln.StartsWith("#") = False Then
-                                    ' Lines are tab separated, and a missing third field leaves
-                                    ' ClauseSection empty because the index error is swallowed.
-                                    Dim tsv As String() = Split(ln, vbTab)
-                                    Dim ClauseNumber As String = tsv(0)
-                                    Dim ClauseDescription As String = ""
-                                    Dim ClauseSection As String = ""
-                                    If tsv.Count > 1 Then
-                                        Try
-                                            ClauseDescription = tsv(1)
-                                        Catch ex As Exception
+                        ' ssUser is set after this check, so the "#User Specific Keynotes" line
+                        ' itself is never treated as a keynote and only later lines are.
+                        If ssUser = True Then
+                            If ln.StartsWith("#") = False Then
+                                ' Lines are tab separated, and a missing third field leaves
+                                ' ClauseSection empty because the index error is swallowed.
+                                Dim tsv As String() = Split(ln, vbTab)
+                                Dim ClauseNumber As String = tsv(0)
+                                Dim ClauseDescription As String = ""
+                                Dim ClauseSection As String = ""
+                                If tsv.Count > 1 Then
+                                    Try
+                                        ClauseDescription = tsv(1)
+                                    Catch ex As Exception
 
-                                        End Try
-                                        Try
-                                            ClauseSection = tsv(2)
-                                        Catch ex As Exception
+                                    End Try
+                                    Try
+                                        ClauseSection = tsv(2)
+                                    Catch ex As Exception
 
-                                        End Try
+                                    End Try
 
-                                    End If
-                                    ' Only lines whose description field is empty or absent become
-                                    ' project keynote nodes.
-                                    If ClauseDescription = "" Then
-                                        Dim nwNode As New Node
-                                        nwNode.Text = ClauseNumber
-                                        nwNode.Name = "custom"
-                                        Dim datapts As New List(Of String)
-                                        datapts.Add(ClauseNumber)
-                                        datapts.Add(ClauseDescription)
-                                        datapts.Add(ClauseSection)
-                                        nwNode.Tag = datapts
-                                        nwNode.ContextMenu = CMS_CKNEditors
-                                        AddHandler nwNode.NodeMouseDown, AddressOf clauseUserNodeMouseDown
-                                        UserKNNode.nodes.Add(nwNode)
-                                        nwNode.Nodes.Add(dummyTag)
-                                        ' Once a project keynote is listed, the load menu is removed,
-                                        ' and it is set back on each line read before the user header.
-                                        UserKNNode.ContextMenu = Nothing
-                                    End If
                                 End If
-                            Else
-                                UserKNNode.ContextMenu = CMS_LoadCustomKeynotes
+                                ' Only lines whose description field is empty or absent become
+                                ' project keynote nodes.
+                                If ClauseDescription = "" Then
+                                    Dim nwNode As New Node
+                                    nwNode.Text = ClauseNumber
+                                    nwNode.Name = "custom"
+                                    Dim datapts As New List(Of String)
+                                    datapts.Add(ClauseNumber)
+                                    datapts.Add(ClauseDescription)
+                                    datapts.Add(ClauseSection)
+                                    nwNode.Tag = datapts
+                                    nwNode.ContextMenu = CMS_CKNEditors
+                                    AddHandler nwNode.NodeMouseDown, AddressOf clauseUserNodeMouseDown
+                                    UserKNNode.nodes.Add(nwNode)
+                                    nwNode.Nodes.Add(dummyTag)
+                                    ' Once a project keynote is listed, the load menu is removed,
+                                    ' and it is set back on each line read before the user header.
+                                    UserKNNode.ContextMenu = Nothing
+                                End If
                             End If
-                            If ln = "#User Specific Keynotes" Then
-                                ssUser = True
-                            End If
-                            ln = objReader.ReadLine()
-                        Loop
-                    End Using
+                        Else
+                            UserKNNode.ContextMenu = CMS_LoadCustomKeynotes
+                        End If
+                        If ln = "#User Specific Keynotes" Then
+                            ssUser = True
+                        End If
+                        ln = objReader.ReadLine()
+                    Loop
+                    objReader.Close()
 
                     ' The sample tag branch is added after the file is read, whichever headers
                     ' were found.
@@ -186,6 +187,8 @@ Partial Public Class frm_mewMainUI
                 End If
             End If
         Catch ex As Exception
+            ' A read that fails part way still releases the keynote file.
+            If objReader IsNot Nothing Then objReader.Close()
             errorReport(ex)
         End Try
     End Sub
