@@ -32,7 +32,7 @@ Public Class Form1
                 End If
 
                 Dim dortedexid As String = args(2)
-                Dim workspaceGuid As String = args(3)
+                Dim password As String = args(3)
                 Dim output_dir As String = args(4)
 
                 ' '*' stands for a space, so a path containing spaces can arrive as one argument.
@@ -47,7 +47,7 @@ Public Class Form1
                 ElseIf String.IsNullOrWhiteSpace(dortedexid) Then
                     MessageBox.Show("Parameter 2 Invalid", "Command Line Parameter", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     System.Environment.ExitCode = 2
-                ElseIf String.IsNullOrWhiteSpace(workspaceGuid) Then
+                ElseIf String.IsNullOrWhiteSpace(password) Then
                     MessageBox.Show("Parameter 3 Invalid", "Command Line Parameter", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     System.Environment.ExitCode = 2
                 ElseIf String.IsNullOrWhiteSpace(output_dir) Then
@@ -67,12 +67,12 @@ Public Class Form1
 
                         End Try
 
-                        ' The line needs at least three '|' fields in the order people, employee,
-                        ' email. Fewer fields throw and give exit code 1.
+                        ' The line needs at least three '|' fields in the order add-in version, host
+                        ' version, operating system. Fewer fields throw and give exit code 1.
                         Dim input_arr() As String = Split(contents, "|")
-                        Dim peopleGuid As String = input_arr(0)
-                        Dim employeeGuid As String = input_arr(1)
-                        Dim email As String = input_arr(2)
+                        Dim masterKeyVersion As String = input_arr(0)
+                        Dim cadDescription As String = input_arr(1)
+                        Dim osDescription As String = input_arr(2)
 
 
                         ' A "Check#" prefix takes precedence, so "Check#Doc" fetches last-update
@@ -81,7 +81,7 @@ Public Class Form1
                             Try
                                 Dim serv As New CalnonorSvr.MasterKey2Client
 
-                                Dim xresult As XElement = serv.GetSpecDocLastUpdated(dortedexid, workspaceGuid, docarg)
+                                Dim xresult As XElement = serv.GetSpecDocLastUpdated(dortedexid, password, docarg)
                                 xresult.Save(output_dir & "\updatedCheck-" & docarg & ".xml")
                                 serv.Close()
                                 System.Environment.ExitCode = 0
@@ -94,7 +94,7 @@ Public Class Form1
                             If docarg = "Doc" Then
                                 Try
                                     Dim serv As New CalnonorSvr.MasterKey2Client
-                                    Dim result As XElement = serv.GetSpecDocList(dortedexid, workspaceGuid, "", "1", peopleGuid, employeeGuid, email)
+                                    Dim result As XElement = serv.GetSpecDocList(dortedexid, password, "", "1", masterKeyVersion, cadDescription, osDescription)
                                     result.Save(output_dir & "\MKProjLst.xml")
                                     serv.Close()
                                     System.Environment.ExitCode = 0
@@ -104,7 +104,7 @@ Public Class Form1
 
                             ElseIf docarg = "CBIKN" Then
                                 Try
-                                    Dim nonewa As Boolean = False
+                                    Dim noWorkSection As Boolean = False
                                     Dim ckeynote As XmlDocument = New XmlDocument()
                                     ' With no resolver, the load does not fetch external DTDs or
                                     ' entities referenced by the file.
@@ -159,7 +159,7 @@ Public Class Form1
                                             ' An empty value or no keynote at all leaves it True.
                                             If isActive = "false" Then activate = False
                                         Else
-                                            nonewa = True
+                                            noWorkSection = True
                                             nodes = ckeynote.DocumentElement.SelectNodes("/Specification/WorkSections/WorkSection/Clauses/Clause/Keynotes/Keynote")
                                             For Each pkeyn As XmlNode In nodes
                                                 keynoteGuid = pkeyn.SelectSingleNode("KeynoteGUID").InnerText
@@ -179,13 +179,13 @@ Public Class Form1
                                     ' The client is created only after parsing, so a parse failure
                                     ' never opens a connection.
                                     Dim serv As New CalnonorSvr.MasterKey2Client
-                                    If nonewa = False Then
-                                        Dim result As XElement = serv.SynchKeynoteUp(dortedexid, workspaceGuid, 2, True, "1", peopleGuid, specID, wsectGuid, clauseGuid, keynoteGuid, keynoteID, keynoteText, peopleIDupdate, activate, True)
+                                    If noWorkSection = False Then
+                                        Dim result As XElement = serv.SynchKeynoteUp(dortedexid, password, 2, True, "1", masterKeyVersion, specID, wsectGuid, clauseGuid, keynoteGuid, keynoteID, keynoteText, peopleIDupdate, activate, True)
                                         result.Save(output_dir & "\CBIKeyNoteReturn.xml")
                                         serv.Close()
                                         System.Environment.ExitCode = 0
                                     Else
-                                        Dim result As XElement = serv.SynchKeynoteUp(dortedexid, workspaceGuid, 2, False, "1", peopleGuid, specID, "", "", keynoteGuid, keynoteID, keynoteText, peopleIDupdate, activate, True)
+                                        Dim result As XElement = serv.SynchKeynoteUp(dortedexid, password, 2, False, "1", masterKeyVersion, specID, "", "", keynoteGuid, keynoteID, keynoteText, peopleIDupdate, activate, True)
                                         result.Save(output_dir & "\CBIKeyNoteReturn.xml")
                                         serv.Close()
                                         System.Environment.ExitCode = 0
@@ -203,7 +203,7 @@ Public Class Form1
                                 ' writes full_1234.xml and small_1234.xml, while "Get#1234" writes
                                 ' only small_1234.xml.
                                 If fullspec = False Then
-                                    result = serv.GetSpecDoc(dortedexid, workspaceGuid, docarg, "1", peopleGuid)
+                                    result = serv.GetSpecDoc(dortedexid, password, docarg, "1", masterKeyVersion)
                                     result.Save(output_dir & "\full_" & docarg & ".xml")
                                     serv.Close()
 
@@ -211,7 +211,7 @@ Public Class Form1
                                 ' The first client was closed above, so a fresh one is needed for
                                 ' the second call.
                                 serv = New CalnonorSvr.MasterKey2Client
-                                result = serv.GetSpecDocList(dortedexid, workspaceGuid, docarg, "1", peopleGuid, employeeGuid, email)
+                                result = serv.GetSpecDocList(dortedexid, password, docarg, "1", masterKeyVersion, cadDescription, osDescription)
                                 result.Save(output_dir & "\small_" & docarg & ".xml")
                                 serv.Close()
                                 System.Environment.ExitCode = 0
@@ -244,8 +244,6 @@ Public Class Form1
     ''' </summary>
     Private Function tb_error(e As Exception) As Boolean
 
-        Dim res As Boolean = False
-
         'Create Task Dialog 
         Dim tb As New TaskDialog("Error Report")
         tb.Id = "TD_ID"
@@ -255,23 +253,23 @@ Public Class Form1
         tb.MainIcon = TaskDialogIcon.TaskDialogIconWarning
 
         tb.MainInstruction = "Error:"
-        tb.MainContent = e.Message.ToString()
+        tb.MainContent = e.Message
         tb.ExpandedContent = e.StackTrace.ToString()
         tb.TitleAutoPrefix = True
 
         'Add custom button permitting errors to be emailed to support 
         tb.AddCommandLink(TaskDialogCommandLinkId.CommandLink1, "Email Error Report to Support.")
-        Dim trotr As TaskDialogResult
-        trotr = tb.Show()
+        Dim tdResult As TaskDialogResult
+        tdResult = tb.Show()
 
-        Select Case trotr
+        Select Case tdResult
             Case TaskDialogResult.CommandLink1
 
                 SendMail(e)
 
         End Select
 
-        Return res
+        Return False
 
     End Function
     ''' <summary>
@@ -284,23 +282,21 @@ Public Class Form1
 
 
             'Create Smtp Client 
-            Dim smtpMail As New SmtpClient("smtp.gmail.com", 587)
+            Dim smtpClient As New SmtpClient("smtp.gmail.com", 587)
 
-            Dim mail As New MailMessage()
-
-            smtpMail.Credentials = New System.Net.NetworkCredential(My.Settings.sConnectorMailUser, My.Settings.sConnectorMailPassword)
-            smtpMail.Host = "smtp.gmail.com"
+            smtpClient.Credentials = New System.Net.NetworkCredential(My.Settings.sConnectorMailUser, My.Settings.sConnectorMailPassword)
+            smtpClient.Host = "smtp.gmail.com"
             ' Port 587 needs EnableSsl so the connection is upgraded before credentials are sent.
-            smtpMail.EnableSsl = True
+            smtpClient.EnableSsl = True
 
 
             Dim msg As MailMessage = New MailMessage()
 
-            Dim clsemail As New frm_email
-            Dim email As String = clsemail.getEmailcredentials()
-            clsemail.Dispose()
+            Dim emailForm As New frm_email
+            Dim nameAndEmail As String = emailForm.getEmailcredentials()
+            emailForm.Dispose()
 
-            Dim arr() As String = Split(email, "*")
+            Dim arr() As String = Split(nameAndEmail, "*")
 
             ' A '*' typed in either field yields more than two parts, so the fixed sender and
             ' plain subject are used. An empty address also gives the fixed sender.
@@ -320,14 +316,14 @@ Public Class Form1
 
             ' getEmailcredentials always inserts one '*', so arr has at least two entries and
             ' arr(1) always exists.
-            msg.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) & System.Environment.NewLine & arr(0) & " : " & arr(1) & System.Environment.NewLine & ex.Message.ToString() & System.Environment.NewLine & System.Environment.NewLine & "----------------------------------------------------------" & System.Environment.NewLine & System.Environment.NewLine & ex.StackTrace.ToString()
-            smtpMail.Send(msg)
+            msg.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) & System.Environment.NewLine & arr(0) & " : " & arr(1) & System.Environment.NewLine & ex.Message & System.Environment.NewLine & System.Environment.NewLine & "----------------------------------------------------------" & System.Environment.NewLine & System.Environment.NewLine & ex.StackTrace.ToString()
+            smtpClient.Send(msg)
             msg.Dispose()
-            smtpMail.Dispose()
+            smtpClient.Dispose()
             MsgBox("email sent sucessfully")
 
         Catch ex1 As Exception
-            MsgBox(ex1.Message.ToString())
+            MsgBox(ex1.Message)
         End Try
 
     End Sub

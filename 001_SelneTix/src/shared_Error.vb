@@ -31,7 +31,7 @@ Module shared_Error
             .AllowCancellation = False,
             .MainIcon = TaskDialogIcon.TaskDialogIconWarning,
             .MainInstruction = "Error:",
-            .MainContent = e.Message.ToString(),
+            .MainContent = e.Message,
             .ExpandedContent = e.StackTrace.ToString(),
             .TitleAutoPrefix = True
         }
@@ -66,14 +66,13 @@ Module shared_Error
             SmtpServer.Credentials = New NetworkCredential(My.Settings.sMailUser, My.Settings.sMailPassword)
             SmtpServer.Host = My.Settings.sMailHost
             SmtpServer.EnableSsl = True
-            SmtpMail = New System.Net.Mail.MailMessage()
-            Dim myform = New frm_email
-            Dim combo = myform.getEmailcredentials()
-            myform.Dispose()
+            Dim emailForm = New frm_email
+            Dim nameAndEmail = emailForm.getEmailcredentials()
+            emailForm.Dispose()
             ' The text is read as "name*address". With exactly two parts, the address becomes the
             ' sender and the name is added to the subject, so "name*a@b" gives From a@b and a
             ' subject ending " - name". An empty address or any other count uses the default sender.
-            Dim myArr() = Split(combo, "*")
+            Dim myArr() = Split(nameAndEmail, "*")
             If myArr.Count = 2 AndAlso myArr(1) <> "" Then
                 SmtpMail.From = New System.Net.Mail.MailAddress(myArr(1))
             Else
@@ -93,14 +92,14 @@ Module shared_Error
                 senderText = myArr(0) + " : " + myArr(1)
             End If
 
-            SmtpMail.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) + Environment.NewLine + senderText + Environment.NewLine + ex.Message.ToString + Environment.NewLine + Environment.NewLine + "----------------------------------------------------------" + Environment.NewLine + Environment.NewLine + ex.StackTrace.ToString
+            SmtpMail.Body = String.Format("Version {0}", My.Application.Info.Version.ToString()) + Environment.NewLine + senderText + Environment.NewLine + ex.Message + Environment.NewLine + Environment.NewLine + "----------------------------------------------------------" + Environment.NewLine + Environment.NewLine + ex.StackTrace.ToString
             SmtpServer.Send(SmtpMail)
             SmtpMail.Dispose()
             SmtpServer.Dispose()
             MsgBox("email sent sucessfully")
 
         Catch mailEx As Exception
-            MsgBox(mailEx.Message.ToString)
+            MsgBox(mailEx.Message)
 
         End Try
 
