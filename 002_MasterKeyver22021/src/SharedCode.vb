@@ -48,8 +48,8 @@ Module SharedCode
             Dim s As Schema = sb.Finish()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 
@@ -97,8 +97,8 @@ Module SharedCode
                 & vbCrLf & " WSGUID -> " & WSGUID & vbCrLf & "ClauseGUId -> " & clauseGUID & vbCrLf & _
                 "KeyValue -> " & keyValue & " -" & keyText)
         Catch ex As Exception
-            Logger(ex.Message.ToString)
-            Logger(ex.StackTrace.ToString)
+            Logger(ex.Message)
+            Logger(ex.StackTrace)
         End Try
 
     End Sub
@@ -108,7 +108,7 @@ Module SharedCode
             Dim kt As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
             ' Any failure returns "1", including a table with no external resource reference or a
             ' reference without a DBKey entry.
-            Dim er As ExternalResourceReference = CType(kt, Element).GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
+            Dim er As ExternalResourceReference = kt.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
 
             Dim sr As Dictionary(Of String, String) = New Dictionary(Of String, String)
 
@@ -144,8 +144,8 @@ Module SharedCode
             Return pschema
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
             Return Nothing
         End Try
 
@@ -174,8 +174,8 @@ Module SharedCode
             PI.SetEntity(pe)
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 #End Region
@@ -244,8 +244,8 @@ Module SharedCode
             writePGUIDData(specGUID, pI, docName)
             myTran.Commit()
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
 
     End Sub
