@@ -110,7 +110,7 @@ Module SharedCode
             ' reference without a DBKey entry.
             Dim er As ExternalResourceReference = kt.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
 
-            Dim sr As Dictionary(Of String, String) = New Dictionary(Of String, String)
+            Dim sr As Dictionary(Of String, String)
 
             sr = er.GetReferenceInformation()
             Return sr("DBKey")
@@ -468,7 +468,6 @@ Module SharedCode
         End Try
 
         Logger("Dortedex Final Elements count => " & collector2.Count.ToString)
-        Dim i As Integer = 0
         ' UnrelatedKNElements is cleared on every call, including calls with NewReconcileClicked
         ' False, which leave it empty.
         UnrelatedKNElements.Clear()
@@ -743,10 +742,9 @@ Module SharedCode
 
         Dim xmlProjectNodes As Xml.XmlNodeList = xmlDataDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
 
-        Dim orphaned As Boolean = False
         For Each xNode As Xml.XmlNode In xmlProjectNodes
 
-            Dim wstods As New List(Of String)
+            Dim wstods As List(Of String)
             For Each xInstNode As Xml.XmlNode In xNode.ChildNodes
                 wstods = New List(Of String)
                 For Each xsNode As Xml.XmlElement In xInstNode.ChildNodes
@@ -1011,7 +1009,7 @@ Module SharedCode
             ' The file is overwritten with "assemblyVersion|revitVersion-build|OSVersion". If the
             ' folder does not exist, the write fails silently.
             Dim VerOSStr As New System.IO.StreamWriter(My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID & "\info.txt", False)
-            Dim logLine As String = ""
+            Dim logLine As String
             logLine = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString & "|"
             logLine += uiapp.VersionNumber & "-" & uiapp.VersionBuild & "|"
             logLine = logLine & System.Environment.OSVersion.ToString
@@ -1351,9 +1349,6 @@ Module SharedCode
         Dim fc As FilteredElementCollector = New FilteredElementCollector(formdoc)
         fc.WhereElementIsElementType()
 
-        Dim prmValueFilter As ElementFilter = New ElementIsElementTypeFilter()
-        Dim prmId As ElementId = New ElementId(BuiltInParameter.KEYNOTE_PARAM)
-
         ' This removes every trigger registered for updaterId, including those from
         ' setUpdaterTriggers.
         UpdaterRegistry.RemoveAllTriggers(updaterId)
@@ -1396,13 +1391,10 @@ Module SharedCode
     ''' placement read it that way.
     ''' </summary>
     Public Function getRevitLocation() As System.Drawing.Rectangle
-        Dim rTitle, helpstr1, helpstr2 As String
         Dim currentProcess As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess()
         Dim currentProcessHWND As IntPtr = currentProcess.MainWindowHandle
         Dim bounds As System.Drawing.Rectangle = Nothing
         GetWindowRect(currentProcessHWND, bounds)
-        rTitle = bounds.X
-        helpstr1 = bounds.Y
         Return bounds
     End Function
 
