@@ -560,10 +560,10 @@ Module SharedCode
                     Else
 
                         If NewReconcileClicked Then
-                            ' Elements whose category id equals this number are skipped. The id
+                            ' Elements whose category id equals OST_KeynoteTags are skipped. The id
                             ' string is converted to a number for the comparison. Elements with no
                             ' Category throw here, and the outer Try skips them.
-                            If Not f.Category.Id.ToString = -2005029 Then
+                            If Not f.Category.Id.ToString = BuiltInCategory.OST_KeynoteTags Then
                                 Dim ownerKNStr As String = ""
 
 
@@ -619,7 +619,7 @@ Module SharedCode
 
                     If NewReconcileClicked Then
 
-                        If Not f.Category.Id.ToString = -2005029 Then
+                        If Not f.Category.Id.ToString = BuiltInCategory.OST_KeynoteTags Then
 
                             Dim ownerKNStr As String = ""
 
