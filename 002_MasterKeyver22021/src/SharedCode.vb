@@ -744,15 +744,15 @@ Module SharedCode
 
         For Each xNode As Xml.XmlNode In xmlProjectNodes
 
-            Dim wstods As List(Of String)
+            Dim wsdata As List(Of String)
             For Each xInstNode As Xml.XmlNode In xNode.ChildNodes
-                wstods = New List(Of String)
+                wsdata = New List(Of String)
                 For Each xsNode As Xml.XmlElement In xInstNode.ChildNodes
-                    wstods.Add(xsNode.InnerText)
+                    wsdata.Add(xsNode.InnerText)
                 Next
                 ' Sections whose second field starts with "1" are skipped together with all their
                 ' clauses.
-                If wstods(1).StartsWith("1") Then
+                If wsdata(1).StartsWith("1") Then
                 Else
 
                     Dim status As String = ""
@@ -760,7 +760,7 @@ Module SharedCode
                     ' The duplicate check has to run before c is added to result. Otherwise the
                     ' new work section would match itself and every section would be marked
                     ' DuplicateWS.
-                    Dim dupItems = From vp As cl_kn_NextGenDoc In result Where vp.KeynoteNo = wstods(1) & wstods(2) Select vp
+                    Dim dupItems = From vp As cl_kn_NextGenDoc In result Where vp.KeynoteNo = wsdata(1) & wsdata(2) Select vp
 
                     ' When a keynote number repeats, the earlier section, its clauses and their
                     ' custom items are all marked DuplicateWS. The new section and everything
@@ -785,10 +785,10 @@ Module SharedCode
 
 
                     Dim c = New cl_kn_NextGenDoc
-                    c.KeynoteNo = wstods(1) & wstods(2)
-                    c.KeynoteText = txtFormater(wstods(3))
+                    c.KeynoteNo = wsdata(1) & wsdata(2)
+                    c.KeynoteText = txtFormater(wsdata(3))
                     c.KeynoteParant = "Root"
-                    c.KeynoteGUID = wstods(0)
+                    c.KeynoteGUID = wsdata(0)
                     c.KeynoteType = "WS"
                     c.KeynoteStatus = status
 
@@ -799,10 +799,10 @@ Module SharedCode
                         If xcNodes.Name = "Clauses" Then
                             For Each xCNode As Xml.XmlNode In xcNodes.ChildNodes
                                 Dim csubdata As New List(Of String)
-                                Dim lastCho As Xml.XmlElement = Nothing
+                                Dim lastField As Xml.XmlElement = Nothing
                                 For Each xCSNode As Xml.XmlElement In xCNode.ChildNodes
                                     csubdata.Add(xCSNode.InnerText)
-                                    lastCho = xCSNode
+                                    lastField = xCSNode
                                 Next
 
                                 Dim ch = New cl_kn_NextGenDoc
@@ -821,7 +821,7 @@ Module SharedCode
                                 ' Only clauses with exactly four fields carry custom items, held
                                 ' as children of the last field.
                                 If csubdata.Count = 4 Then
-                                    For Each ccNode As Xml.XmlNode In lastCho.ChildNodes
+                                    For Each ccNode As Xml.XmlNode In lastField.ChildNodes
 
                                         Dim custdata As New List(Of String)
                                         For Each xccNode As Xml.XmlElement In ccNode.ChildNodes
