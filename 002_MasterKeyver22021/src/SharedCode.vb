@@ -48,8 +48,8 @@ Module SharedCode
             Dim s As Schema = sb.Finish()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 
@@ -97,8 +97,8 @@ Module SharedCode
                 & vbCrLf & " WSGUID -> " & WSGUID & vbCrLf & "ClauseGUId -> " & clauseGUID & vbCrLf & _
                 "KeyValue -> " & keyValue & " -" & keyText)
         Catch ex As Exception
-            Logger(ex.Message.ToString)
-            Logger(ex.StackTrace.ToString)
+            Logger(ex.Message)
+            Logger(ex.StackTrace)
         End Try
 
     End Sub
@@ -108,9 +108,9 @@ Module SharedCode
             Dim kt As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
             ' Any failure returns "1", including a table with no external resource reference or a
             ' reference without a DBKey entry.
-            Dim er As ExternalResourceReference = CType(kt, Element).GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
+            Dim er As ExternalResourceReference = kt.GetExternalResourceReference(ExternalResourceTypes.BuiltInExternalResourceTypes.KeynoteTable)
 
-            Dim sr As Dictionary(Of String, String) = New Dictionary(Of String, String)
+            Dim sr As Dictionary(Of String, String)
 
             sr = er.GetReferenceInformation()
             Return sr("DBKey")
@@ -144,8 +144,8 @@ Module SharedCode
             Return pschema
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
             Return Nothing
         End Try
 
@@ -174,8 +174,8 @@ Module SharedCode
             PI.SetEntity(pe)
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 #End Region
@@ -244,8 +244,8 @@ Module SharedCode
             writePGUIDData(specGUID, pI, docName)
             myTran.Commit()
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
 
     End Sub
@@ -468,7 +468,6 @@ Module SharedCode
         End Try
 
         Logger("Dortedex Final Elements count => " & collector2.Count.ToString)
-        Dim i As Integer = 0
         ' UnrelatedKNElements is cleared on every call, including calls with NewReconcileClicked
         ' False, which leave it empty.
         UnrelatedKNElements.Clear()
@@ -561,10 +560,10 @@ Module SharedCode
                     Else
 
                         If NewReconcileClicked Then
-                            ' Elements whose category id equals this number are skipped. The id
+                            ' Elements whose category id equals OST_KeynoteTags are skipped. The id
                             ' string is converted to a number for the comparison. Elements with no
                             ' Category throw here, and the outer Try skips them.
-                            If Not f.Category.Id.ToString = -2005029 Then
+                            If Not f.Category.Id.ToString = BuiltInCategory.OST_KeynoteTags Then
                                 Dim ownerKNStr As String = ""
 
 
@@ -620,7 +619,7 @@ Module SharedCode
 
                     If NewReconcileClicked Then
 
-                        If Not f.Category.Id.ToString = -2005029 Then
+                        If Not f.Category.Id.ToString = BuiltInCategory.OST_KeynoteTags Then
 
                             Dim ownerKNStr As String = ""
 
@@ -743,18 +742,17 @@ Module SharedCode
 
         Dim xmlProjectNodes As Xml.XmlNodeList = xmlDataDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
 
-        Dim orphaned As Boolean = False
         For Each xNode As Xml.XmlNode In xmlProjectNodes
 
-            Dim wstods As New List(Of String)
+            Dim wsdata As List(Of String)
             For Each xInstNode As Xml.XmlNode In xNode.ChildNodes
-                wstods = New List(Of String)
+                wsdata = New List(Of String)
                 For Each xsNode As Xml.XmlElement In xInstNode.ChildNodes
-                    wstods.Add(xsNode.InnerText)
+                    wsdata.Add(xsNode.InnerText)
                 Next
                 ' Sections whose second field starts with "1" are skipped together with all their
                 ' clauses.
-                If wstods(1).StartsWith("1") Then
+                If wsdata(1).StartsWith("1") Then
                 Else
 
                     Dim status As String = ""
@@ -762,7 +760,7 @@ Module SharedCode
                     ' The duplicate check has to run before c is added to result. Otherwise the
                     ' new work section would match itself and every section would be marked
                     ' DuplicateWS.
-                    Dim dupItems = From vp As cl_kn_NextGenDoc In result Where vp.KeynoteNo = wstods(1) & wstods(2) Select vp
+                    Dim dupItems = From vp As cl_kn_NextGenDoc In result Where vp.KeynoteNo = wsdata(1) & wsdata(2) Select vp
 
                     ' When a keynote number repeats, the earlier section, its clauses and their
                     ' custom items are all marked DuplicateWS. The new section and everything
@@ -787,10 +785,10 @@ Module SharedCode
 
 
                     Dim c = New cl_kn_NextGenDoc
-                    c.KeynoteNo = wstods(1) & wstods(2)
-                    c.KeynoteText = txtFormater(wstods(3))
+                    c.KeynoteNo = wsdata(1) & wsdata(2)
+                    c.KeynoteText = txtFormater(wsdata(3))
                     c.KeynoteParant = "Root"
-                    c.KeynoteGUID = wstods(0)
+                    c.KeynoteGUID = wsdata(0)
                     c.KeynoteType = "WS"
                     c.KeynoteStatus = status
 
@@ -801,10 +799,10 @@ Module SharedCode
                         If xcNodes.Name = "Clauses" Then
                             For Each xCNode As Xml.XmlNode In xcNodes.ChildNodes
                                 Dim csubdata As New List(Of String)
-                                Dim lastCho As Xml.XmlElement = Nothing
+                                Dim lastField As Xml.XmlElement = Nothing
                                 For Each xCSNode As Xml.XmlElement In xCNode.ChildNodes
                                     csubdata.Add(xCSNode.InnerText)
-                                    lastCho = xCSNode
+                                    lastField = xCSNode
                                 Next
 
                                 Dim ch = New cl_kn_NextGenDoc
@@ -823,7 +821,7 @@ Module SharedCode
                                 ' Only clauses with exactly four fields carry custom items, held
                                 ' as children of the last field.
                                 If csubdata.Count = 4 Then
-                                    For Each ccNode As Xml.XmlNode In lastCho.ChildNodes
+                                    For Each ccNode As Xml.XmlNode In lastField.ChildNodes
 
                                         Dim custdata As New List(Of String)
                                         For Each xccNode As Xml.XmlElement In ccNode.ChildNodes
@@ -1011,7 +1009,7 @@ Module SharedCode
             ' The file is overwritten with "assemblyVersion|revitVersion-build|OSVersion". If the
             ' folder does not exist, the write fails silently.
             Dim VerOSStr As New System.IO.StreamWriter(My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID & "\info.txt", False)
-            Dim logLine As String = ""
+            Dim logLine As String
             logLine = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString & "|"
             logLine += uiapp.VersionNumber & "-" & uiapp.VersionBuild & "|"
             logLine = logLine & System.Environment.OSVersion.ToString
@@ -1351,9 +1349,6 @@ Module SharedCode
         Dim fc As FilteredElementCollector = New FilteredElementCollector(formdoc)
         fc.WhereElementIsElementType()
 
-        Dim prmValueFilter As ElementFilter = New ElementIsElementTypeFilter()
-        Dim prmId As ElementId = New ElementId(BuiltInParameter.KEYNOTE_PARAM)
-
         ' This removes every trigger registered for updaterId, including those from
         ' setUpdaterTriggers.
         UpdaterRegistry.RemoveAllTriggers(updaterId)
@@ -1396,13 +1391,10 @@ Module SharedCode
     ''' placement read it that way.
     ''' </summary>
     Public Function getRevitLocation() As System.Drawing.Rectangle
-        Dim rTitle, helpstr1, helpstr2 As String
         Dim currentProcess As Diagnostics.Process = Diagnostics.Process.GetCurrentProcess()
         Dim currentProcessHWND As IntPtr = currentProcess.MainWindowHandle
         Dim bounds As System.Drawing.Rectangle = Nothing
         GetWindowRect(currentProcessHWND, bounds)
-        rTitle = bounds.X
-        helpstr1 = bounds.Y
         Return bounds
     End Function
 
