@@ -398,7 +398,7 @@ Partial Public Class frm_mewMainUI
                     Dim xDoc As XElement = XElement.Load(Directory & "\updatedCheck-" & nGUID & ".xml")
                     ' Set only after the small download succeeds. Otherwise the previous value
                     ' stays and is compared again on completion.
-                    mk_ServerSideDataUpdated = xDoc.Element("DateUpdated").Value.ToString()
+                    mk_ServerSideDataUpdated = xDoc.Element("DateUpdated").Value
 
                     If mk_ServerSideDataUpdated <> mk_LocalSideDataUpdated Then
                         Dim KNDN As Boolean = downloadNextGenProjectKN(nGUID)

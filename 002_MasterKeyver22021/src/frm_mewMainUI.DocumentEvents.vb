@@ -210,8 +210,8 @@ Partial Public Class frm_mewMainUI
                         ' set from the same DateUpdated value, so the cache counts as current.
                         If System.IO.File.Exists(tempFldpath + "\full_" + projectGUID + ".xml") Then
                             Dim xmlStateDoc_1 As XElement = XElement.Load(tempFldpath + "\updatedCheck-" + projectGUID + ".xml")
-                            mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
-                            mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
+                            mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
+                            mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
                             kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
 
                         Else
@@ -223,8 +223,8 @@ Partial Public Class frm_mewMainUI
                             If downloadNextGenProjectKN(projectGUID) = True Then
                                 If downloadNextGenProjectKNSmall(projectGUID, smallDownloadFlag) Then
                                     Dim xmlStateDoc_1 As XElement = XElement.Load(tempFldpath + "\updatedCheck-" + projectGUID + ".xml")
-                                    mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
-                                    mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
+                                    mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
+                                    mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
                                     kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
 
 
@@ -605,8 +605,8 @@ Partial Public Class frm_mewMainUI
                                         Next
                                     End If
                                 Catch ex As Exception
-                                    MsgBox(ex.Message.ToString)
-                                    MsgBox(ex.StackTrace.ToString)
+                                    MsgBox(ex.Message)
+                                    MsgBox(ex.StackTrace)
                                     Return False
                                 End Try
 

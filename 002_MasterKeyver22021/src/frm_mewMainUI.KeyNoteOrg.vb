@@ -59,7 +59,7 @@ Partial Public Class frm_mewMainUI
                     titleCell.Text = ""
                     If section.KeynoteText = "" Then
                     Else
-                        titleCell.Text = " - " & section.KeynoteText.ToString
+                        titleCell.Text = " - " & section.KeynoteText
                     End If
                     sectionCell.Editable = False
                     If parSection.KeynoteType = "WS" Then
@@ -400,8 +400,8 @@ Partial Public Class frm_mewMainUI
                                         ' "UpdateNoTxt" over "UpdateNo", and the third entry then
                                         ' holds the new raw text instead of "".
                                         Dim noTxtnew As Boolean = False
-                                        If CL_Text <> SharedCode.txtFormater(cL(2).ToString) Then
-                                            SharedVars.clausestoBeUpdated.Add(cL(2).ToString)
+                                        If CL_Text <> SharedCode.txtFormater(cL(2)) Then
+                                            SharedVars.clausestoBeUpdated.Add(cL(2))
                                             noTxtnew = True
                                         Else
                                             SharedVars.clausestoBeUpdated.Add("")
@@ -432,10 +432,10 @@ Partial Public Class frm_mewMainUI
                                         ' below.
                                         Return True
                                     End If
-                                    If CL_Text <> SharedCode.txtFormater(cL(2).ToString) Then 'are both texts the same
+                                    If CL_Text <> SharedCode.txtFormater(cL(2)) Then 'are both texts the same
                                         SharedVars.clausestoBeUpdated.Add(CL_GUID)
                                         SharedVars.clausestoBeUpdated.Add(nM(1) + nM(2) + "_4." + cL(1))
-                                        SharedVars.clausestoBeUpdated.Add(cL(2).ToString)
+                                        SharedVars.clausestoBeUpdated.Add(cL(2))
                                         SharedVars.clausestoBeUpdated.Add("Clause")  ' Is it workset or clause?
                                         SharedVars.clausestoBeUpdated.Add("Update") ' Delete or update?
 

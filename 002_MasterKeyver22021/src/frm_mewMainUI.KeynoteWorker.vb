@@ -169,7 +169,7 @@ Partial Public Class frm_mewMainUI
                             waitCount += 1
                         End While
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
+                        MsgBox(ex.Message & ex.StackTrace)
                         e.Result = ex.Message & "|MasterKey Error"
                     End Try
 
@@ -199,7 +199,7 @@ Partial Public Class frm_mewMainUI
 
 
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
+                        MsgBox(ex.Message & ex.StackTrace)
                     End Try
 
                     'Upload edited keynote
@@ -211,7 +211,7 @@ Partial Public Class frm_mewMainUI
                         If SharedCode.uploadloadCBIKNInfo = True Then
 
                             'Update the kn_NextGenDoc object to reflect the changes
-                            Dim tictBoxNode = CType(editedCell.Parent.Parent, Node)
+                            Dim tictBoxNode = editedCell.Parent.Parent
                             Dim CBINode As cl_kn_NextGenDoc = CType(tictBoxNode.Tag, cl_kn_NextGenDoc)
                             Dim editedNode As Node = editedCell.Parent
                             Dim editedKN As cl_kn_NextGenDoc = CType(editedNode.Tag, cl_kn_NextGenDoc)
@@ -303,8 +303,8 @@ Partial Public Class frm_mewMainUI
                                             tempNxtGen.KeynoteText = SharedCode.txtFormater(kNode.SelectSingleNode("KeynoteText").InnerText)
                                             tempNxtGen.KeynoteType = "CBICustom"
                                             tempNxtGen.KeynoteDeleted = kNode.SelectSingleNode("IsDeleted").InnerText
-                                            tempNxtGen.dateModified = kNode.SelectSingleNode("DateLastUpdated").InnerText.ToString
-                                            tempNxtGen.PersonModified = kNode.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText.ToString
+                                            tempNxtGen.dateModified = kNode.SelectSingleNode("DateLastUpdated").InnerText
+                                            tempNxtGen.PersonModified = kNode.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
                                             CBICustomAddList.Add(tempNxtGen)
                                         Next
                                         Exit For

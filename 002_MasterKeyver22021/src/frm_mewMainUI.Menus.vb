@@ -79,8 +79,8 @@ Partial Public Class frm_mewMainUI
         Catch ex As Exception
             If client IsNot Nothing Then client.Abort()
 
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
 
         MsgBox("done")
@@ -364,7 +364,7 @@ Partial Public Class frm_mewMainUI
 
         ' The cell count is the deleted flag here. Exactly 3 cells means a live keynote. Any other
         ' count is treated as deleted, so only Reinstate is offered.
-        If CBool(curentNode.Cells.Count = 3) Then
+        If curentNode.Cells.Count = 3 Then
 
             ReinstateToolStripMenuItem.Enabled = False
             DeleteToolStripMenuItem.Enabled = True

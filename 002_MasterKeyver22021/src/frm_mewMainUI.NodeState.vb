@@ -345,7 +345,7 @@ NextLine:
                         End If
                     End If
                 Catch ex As Exception
-                    MsgBox(ex.Message.ToString)
+                    MsgBox(ex.Message)
                 End Try
             End If
         Catch ex As Exception

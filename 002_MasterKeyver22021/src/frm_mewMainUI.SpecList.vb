@@ -140,7 +140,7 @@ Partial Public Class frm_mewMainUI
                                     If _
                                         Not IsNothing(SharedVars.foundDocNode) Then
                                         PNode.Text = ItemArray(3)
-                                        PNode.Tag = ItemArray(0).ToString
+                                        PNode.Tag = ItemArray(0)
                                         AddHandler PNode.NodeDoubleClick, AddressOf Me.docNodeClick
                                         SharedVars.foundDocNode.Nodes.Add(PNode)
                                     Else
@@ -160,7 +160,7 @@ Partial Public Class frm_mewMainUI
                                         End If
 
                                         PNode.Text = ItemArray(3)
-                                        PNode.Tag = ItemArray(0).ToString
+                                        PNode.Tag = ItemArray(0)
                                         AddHandler PNode.NodeDoubleClick, AddressOf Me.docNodeClick
                                         cNode.Nodes.Add(PNode)
                                     End If
