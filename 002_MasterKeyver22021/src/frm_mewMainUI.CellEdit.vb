@@ -558,7 +558,6 @@ Partial Public Class frm_mewMainUI
         ' The tree is rebuilt from searchNodes. Only nodes whose parent is "Root" or empty are
         ' added back as top-level nodes and coloured.
         AdvTree_KNTree.Nodes.Clear()
-        Dim colorSearchNode As String = ""
         For Each s As DevComponents.AdvTree.Node In searchNodes
             Dim sk As cl_kn_NextGenDoc = s.Tag
 

@@ -53,8 +53,6 @@ Partial Public Class frm_mewMainUI
             handlerPlaceKeynote = New ExtEventPlaceKeynote()
             ExEventPlaceKeynote = ExternalEvent.Create(handlerPlaceKeynote)
 
-            Dim scriptItem As ResultItem = New ResultItem()
-
             ' Publishes this form instance for code outside the form.
             sharedFrm = Me
             AddHandler sharedUIApp.DockableFrameFocusChanged, AddressOf Application_DockableDiaChanged

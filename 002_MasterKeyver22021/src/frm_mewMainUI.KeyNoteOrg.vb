@@ -15,7 +15,7 @@ Partial Public Class frm_mewMainUI
         Try
             ''If the selected Keynote is found but it shows a duplicate WS error then no reason to print out sub nodes
             If SharedVars.Searching = False Then
-                Dim fSection As New cl_kn_NextGenDoc
+                Dim fSection As cl_kn_NextGenDoc
                 If SuperTabControl1.SelectedTab.Name = "SuperTabItem2" Then
                     If SharedVars.internetConnectionAvaiable = True Then
                         ' RunWorkerAsync throws InvalidOperationException if the worker is still
@@ -26,8 +26,7 @@ Partial Public Class frm_mewMainUI
                     End If
                 End If
                 Dim nodeKN As DevComponents.AdvTree.Node = e.Node
-                ' The node's Tag must be a cl_kn_NextGenDoc; it replaces the instance created
-                ' above.
+                ' The node's Tag must be a cl_kn_NextGenDoc.
                 fSection = nodeKN.Tag
                 If fSection.KeynoteStatus = "DuplicateWS" Then
                     ' A duplicate worksection gets one non-editable message child in place of its
@@ -326,7 +325,6 @@ Partial Public Class frm_mewMainUI
             For Each csn As XmlNode In rn.ChildNodes
                 For Each designSection As XmlElement In csn.ChildNodes
                     If WS_GUID = designSection.InnerText Then
-                        Dim doesExist = False
                         Dim nM As New List(Of String)
                         For Each wsTitle As XmlElement In csn.ChildNodes
                             nM.Add(wsTitle.InnerText)
@@ -381,7 +379,6 @@ Partial Public Class frm_mewMainUI
                             For Each clause As XmlNode In dsw.ChildNodes
 
 
-                                Dim needsUpdating As String = Nothing
                                 Dim cL As New List(Of String)
                                 ' A clause element needs at least three children, since cL(0) to
                                 ' cL(2) are read without a count check.

@@ -326,11 +326,10 @@ Partial Public Class frm_mewMainUI
                                     SharedVars.kn_NextGenDoc.Add(ctb)
                                 Next
                             End If
-                            Dim cbiNode1 As Node = tictBoxNode
                             ' Collapsing and then expanding makes the node redraw its children
                             ' from the updated data.
-                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Collapse()))
-                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Expand()))
+                            Me.Invoke(New MethodInvoker(Sub() tictBoxNode.Collapse()))
+                            Me.Invoke(New MethodInvoker(Sub() tictBoxNode.Expand()))
                         End If
                     End If
 

@@ -381,18 +381,18 @@ Partial Public Class frm_mewMainUI
 
     Private Sub Btn_Linked_Click(sender As Object, e As EventArgs) Handles Btn_Linked.Click
         If wasReloadSucessfull = True Then
-            Dim result As DialogResult = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             Dim kbPub As KeynoteTable = KeynoteTable.GetKeynoteTable(cDoc)
             Dim wasCheckedoutByother As String = ""
             ' The name of the user who holds the keynote table checkout comes back through
             ' wasCheckedoutByother.
-            Dim stch As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, kbPub.Id, wasCheckedoutByother)
+            WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, kbPub.Id, wasCheckedoutByother)
             Dim txt As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." & vbCrLf
             txt += vbCrLf & "This is because user – " & wasCheckedoutByother & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf
             txt += vbCrLf & "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." & vbCrLf
             txt += vbCrLf & "Please save to central at regular intervals to safeguard your work."
-            Dim result As DialogResult = MessageBox.Show(txt, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(txt, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub

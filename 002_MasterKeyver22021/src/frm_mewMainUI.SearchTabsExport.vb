@@ -259,7 +259,6 @@ Partial Public Class frm_mewMainUI
         If saveFileDialog1.ShowDialog Then
 
             Dim sfilepath As String = Nothing
-            Dim fn As String = Nothing
 
             sfilepath = saveFileDialog1.FileName
 
@@ -304,7 +303,6 @@ Partial Public Class frm_mewMainUI
 
 
             Dim sfilepath As String = Nothing
-            Dim fn As String = Nothing
 
             sfilepath = saveFileDialog1.FileName
 
@@ -491,7 +489,7 @@ Partial Public Class frm_mewMainUI
 
     Private Sub ProgressBarX1_MouseClick(sender As Object, e As MouseEventArgs) Handles ProgressBarX1.MouseClick
         If SharedVars.wasReloadSucessfull Then
-            Dim dg As DialogResult = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
 
             Dim ktable As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedCode.get_cDoc())
@@ -502,10 +500,10 @@ Partial Public Class frm_mewMainUI
 
             ' GetCheckoutStatus writes the name of the owning user into OwnedbyUser. That name is
             ' spliced between S1 and S2.
-            Dim cStatus = WorksharingUtils.GetCheckoutStatus(SharedVars.formapp.ActiveUIDocument.Document, ktable.Id, OwnedbyUser)
+            WorksharingUtils.GetCheckoutStatus(SharedVars.formapp.ActiveUIDocument.Document, ktable.Id, OwnedbyUser)
             Dim S4 As String = S1 & OwnedbyUser & S2 & S3
 
-            Dim dg As DialogResult = MessageBox.Show(S4, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(S4, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 

@@ -241,7 +241,7 @@ Partial Public Class frm_mewMainUI
     ''' the others the caller keeps its previous value.
     ''' </summary>
     Private Sub formatNodeTxt(ByVal n As Node, ByRef status As String)
-        Dim selecteditem As New cl_kn_NextGenDoc
+        Dim selecteditem As cl_kn_NextGenDoc
         selecteditem = n.Tag
         Dim KNType As String
 
