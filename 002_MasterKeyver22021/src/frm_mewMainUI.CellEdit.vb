@@ -388,8 +388,8 @@ Partial Public Class frm_mewMainUI
         e.Result = Nothing
         If IsConnectionAvailable() = False Then
         Else
-            Dim pGUID As String = ""
-            Dim nGUID = readPGUIDData(pGUID)
+            Dim pName As String = ""
+            Dim nGUID = readPGUIDData(pName)
             If nGUID Is Nothing = False Then
                 Dim Directory = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID.Replace(" ", "*")
                 Dim TrueFalseFirstSet As Boolean
@@ -477,8 +477,8 @@ Partial Public Class frm_mewMainUI
     ''' after it.
     ''' </summary>
     Private Sub SplitBtn_Refresh_Click_1(sender As Object, e As EventArgs)
-        Dim pGUI As String = ""
-        Dim nGUID = readPGUIDData(pGUI)
+        Dim pName As String = ""
+        Dim nGUID = readPGUIDData(pName)
         If nGUID Is Nothing = False Then
             If downloadNextGenProjectKN(nGUID) = True Then
                 kn_NextGenDoc.Clear()

@@ -131,18 +131,18 @@ Partial Public Class frm_mewMainUI
                             MsgBox("Failed")
 
                         End If
-                        Dim PGUIDStr As String = ""
-                        SharedCode.readPGUIDData(PGUIDStr)
-                        Me.Invoke(New MethodInvoker(Sub() LabelX1.Text = PGUIDStr))
+                        Dim projectName As String = ""
+                        SharedCode.readPGUIDData(projectName)
+                        Me.Invoke(New MethodInvoker(Sub() LabelX1.Text = projectName))
 
-                        ' The resource change runs only after a successful reload. PGUIDStr from
+                        ' The resource change runs only after a successful reload. projectName from
                         ' readPGUIDData is passed as the project name.
                         If SharedVars.wasReloadSucessfull Then
                             'Manage resource file
                             progressMessageTxt = "Changing Resource."
                             BackgroundWorker1.ReportProgress(0)
                             SharedVars.SharedBol = True
-                            handler.ProjectName = PGUIDStr
+                            handler.ProjectName = projectName
                             handler.bttonClick = "changeResource"
                             ExEvent.Raise()
 
@@ -206,8 +206,8 @@ Partial Public Class frm_mewMainUI
                 ElseIf BGWType = 3 Then
                     progressMessageTxt = "Uploading Keynote to NextGen Server."
                     BackgroundWorker1.ReportProgress(0)
-                    Dim PGUIDStr As String = ""
-                    If createCBICustomXMLData(editedCell, readPGUIDData(PGUIDStr), Nothing) = True Then
+                    Dim projectName As String = ""
+                    If createCBICustomXMLData(editedCell, readPGUIDData(projectName), Nothing) = True Then
                         If SharedCode.uploadloadCBIKNInfo = True Then
 
                             'Update the kn_NextGenDoc object to reflect the changes

@@ -345,16 +345,16 @@ Partial Public Class frm_mewMainUI
         SuperTabControl1.Location = New System.Drawing.Point(2, 28 * scale)
         ResizeControls()
         If LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim pGUID As String = ""
-            Dim sName = SharedCode.readPGUIDData(pGUID)
-            If Not sName Is Nothing Then
-                LabelX1.Text = pGUID
+            Dim pName As String = ""
+            Dim pGUID = SharedCode.readPGUIDData(pName)
+            If Not pGUID Is Nothing Then
+                LabelX1.Text = pName
             End If
         Else
-            Dim wsGUID As String = ""
-            Dim wsName = SharedCode.readPGUIDData(wsGUID)
-            If Not wsName Is Nothing Then
-                LabelX1.Text = wsGUID
+            Dim wsName As String = ""
+            Dim wsGUID = SharedCode.readPGUIDData(wsName)
+            If Not wsGUID Is Nothing Then
+                LabelX1.Text = wsName
             End If
         End If
         ' With no user name set, the settings form runs first. If it returns False, the background
@@ -388,10 +388,10 @@ Partial Public Class frm_mewMainUI
         ' puts the tabs at y = 84.
         SuperTabControl1.Location = New System.Drawing.Point(2, 56 * scale)
         ResizeControls()
-        Dim wsGUID As String = ""
-        Dim wsName = SharedCode.readPGUIDData(wsGUID)
-        If Not wsName Is Nothing Then
-            LabelX1.Text = wsGUID
+        Dim wsName As String = ""
+        Dim wsGUID = SharedCode.readPGUIDData(wsName)
+        If Not wsGUID Is Nothing Then
+            LabelX1.Text = wsName
         End If
         ' The expanded nodes are recorded before the tree is cleared, so
         ' refreshCurrentlyExpandedNodes can restore them after the rebuild.
@@ -424,18 +424,18 @@ Partial Public Class frm_mewMainUI
 
         ' The label is overwritten only when readPGUIDData returns something other than Nothing.
         If LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim pGUID As String = ""
-            If Not SharedCode.readPGUIDData(pGUID) Is Nothing Then
-                Dim pGUID2 As String = ""
-                SharedCode.readPGUIDData(pGUID2)
-                LabelX1.Text = pGUID2
+            Dim pName As String = ""
+            If Not SharedCode.readPGUIDData(pName) Is Nothing Then
+                Dim pName2 As String = ""
+                SharedCode.readPGUIDData(pName2)
+                LabelX1.Text = pName2
             End If
         Else
-            Dim wsGUID As String = ""
-            If Not SharedCode.readPGUIDData(wsGUID) Is Nothing Then
-                Dim wsGUID2 As String = ""
-                SharedCode.readPGUIDData(wsGUID2)
-                LabelX1.Text = wsGUID2
+            Dim wsName As String = ""
+            If Not SharedCode.readPGUIDData(wsName) Is Nothing Then
+                Dim wsName2 As String = ""
+                SharedCode.readPGUIDData(wsName2)
+                LabelX1.Text = wsName2
             End If
         End If
     End Sub
