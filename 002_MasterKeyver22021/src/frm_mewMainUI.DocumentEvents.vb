@@ -34,9 +34,9 @@ Partial Public Class frm_mewMainUI
     Public Function Application_DocumentSyncingWithCentral(sender As Object, args As Autodesk.Revit.DB.Events.DocumentSynchronizingWithCentralEventArgs)
         ' RelinquishOptions(True) relinquishes everything. Adding CheckedOutElements means every
         ' synchronisation started while this panel is loaded also gives up borrowed elements.
-        Dim relinquisenleishOp As RelinquishOptions = New RelinquishOptions(True)
-        relinquisenleishOp.CheckedOutElements = True
-        args.Options.SetRelinquishOptions(relinquisenleishOp)
+        Dim relinquishOp As RelinquishOptions = New RelinquishOptions(True)
+        relinquishOp.CheckedOutElements = True
+        args.Options.SetRelinquishOptions(relinquishOp)
     End Function
 
     Private Sub frm_mewMainUI_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
@@ -130,13 +130,13 @@ Partial Public Class frm_mewMainUI
             Dim projectGUID As String
 
             Dim PrevActiveDoc As Document = args.PreviousActiveView.Document
-            Dim LinkActivedoc As Document = args.CurrentActiveView.Document
+            Dim CurrentActiveDoc As Document = args.CurrentActiveView.Document
 
             ' Any failure, such as a previous view or document that cannot be read, returns False.
             ' The caller then treats the activation as a switch to a different project.
-            Dim ProjectkeynoteGUIDActive As String = readPGUIDDataFromNamedDoc(PrevActiveDoc)
-            projectGUID = readPGUIDDataFromNamedDoc(LinkActivedoc)
-            If ProjectkeynoteGUIDActive <> projectGUID Then
+            Dim prevProjectGUID As String = readPGUIDDataFromNamedDoc(PrevActiveDoc)
+            projectGUID = readPGUIDDataFromNamedDoc(CurrentActiveDoc)
+            If prevProjectGUID <> projectGUID Then
                 Return False
             End If
 

@@ -211,20 +211,20 @@ Partial Public Class frm_mewMainUI
                         If SharedCode.uploadloadCBIKNInfo = True Then
 
                             'Update the kn_NextGenDoc object to reflect the changes
-                            Dim tictBoxNode = editedCell.Parent.Parent
-                            Dim CBINode As cl_kn_NextGenDoc = CType(tictBoxNode.Tag, cl_kn_NextGenDoc)
+                            Dim groupNode = editedCell.Parent.Parent
+                            Dim CBINode As cl_kn_NextGenDoc = CType(groupNode.Tag, cl_kn_NextGenDoc)
                             Dim editedNode As Node = editedCell.Parent
                             Dim editedKN As cl_kn_NextGenDoc = CType(editedNode.Tag, cl_kn_NextGenDoc)
 
-                            Dim nodeNxtGenDocGUID As String = DirectCast(tictBoxNode.Tag, cl_kn_NextGenDoc).KeynoteGUID
+                            Dim nodeNxtGenDocGUID As String = DirectCast(groupNode.Tag, cl_kn_NextGenDoc).KeynoteGUID
 
                             Dim xmlDoc As New XmlDocument
                             ' The return file sits in the temp masterKey folder named after
                             ' RevitInstanceGUID, with each space replaced by "*".
-                            Dim xmlfile As String = My.Computer.FileSystem.SpecialDirectories.Temp &
+                            Dim xmlFolder As String = My.Computer.FileSystem.SpecialDirectories.Temp &
                                 "\masterKey\" & SharedVars.RevitInstanceGUID.Replace(" ", "*")
                             Dim CBICustomAddList As New List(Of cl_kn_NextGenDoc)
-                            xmlDoc.Load(xmlfile & "\CBIKeyNoteReturn.xml")
+                            xmlDoc.Load(xmlFolder & "\CBIKeyNoteReturn.xml")
 
                             Dim xmlNodeList As XmlNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Specification")
                             ' Each Specification node overwrites both dates, so the last one wins,
@@ -236,7 +236,7 @@ Partial Public Class frm_mewMainUI
 
                             ' Project keynotes are matched by keynote ID. Any other group is
                             ' treated as a CBI clause matched by its GUID.
-                            If tictBoxNode.Name.ToLower = "project keynotes" Then
+                            If groupNode.Name.ToLower = "project keynotes" Then
                                 Try
                                     xmlNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Keynotes_Custom/Keynote_Custom")
                                     For Each kNode As XmlNode In xmlNodeList
@@ -258,15 +258,15 @@ Partial Public Class frm_mewMainUI
                                             editedNode.Tag = tempNxtGen
 
                                             'Check whether the kn_NextGenDoc already holds the keynote
-                                            Dim lockedKeynoteList As IEnumerable(Of cl_kn_NextGenDoc) =
+                                            Dim existingKeynoteList As IEnumerable(Of cl_kn_NextGenDoc) =
                                                 From qNxtNode In SharedVars.kn_NextGenDoc
                                                 Where qNxtNode.KeynoteGUID = editedKN.KeynoteGUID
                                                 Select qNxtNode
                                             ' If the edited keynote's GUID is already there, that
                                             ' entry gets its deleted flag updated, and nothing is
                                             ' added.
-                                            If lockedKeynoteList.Count > 0 Then
-                                                For Each nextGenNode As cl_kn_NextGenDoc In lockedKeynoteList
+                                            If existingKeynoteList.Count > 0 Then
+                                                For Each nextGenNode As cl_kn_NextGenDoc In existingKeynoteList
                                                     If nextGenNode.KeynoteGUID = editedKN.KeynoteGUID Then
                                                         nextGenNode.KeynoteDeleted = kNode.SelectSingleNode("IsDeleted_Custom").InnerText
 
@@ -328,8 +328,8 @@ Partial Public Class frm_mewMainUI
                             End If
                             ' Collapsing and then expanding makes the node redraw its children
                             ' from the updated data.
-                            Me.Invoke(New MethodInvoker(Sub() tictBoxNode.Collapse()))
-                            Me.Invoke(New MethodInvoker(Sub() tictBoxNode.Expand()))
+                            Me.Invoke(New MethodInvoker(Sub() groupNode.Collapse()))
+                            Me.Invoke(New MethodInvoker(Sub() groupNode.Expand()))
                         End If
                     End If
 

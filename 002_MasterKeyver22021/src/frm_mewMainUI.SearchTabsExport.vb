@@ -83,8 +83,8 @@ Partial Public Class frm_mewMainUI
     Private Function doesPNode(n As Node) As Boolean
         ' The node's Tag is used as the name to look up. The result is True only if a node with
         ' that name exists in AdvTree_KNTree.
-        Dim testFInode = AdvTree_KNTree.FindNodeByName(n.Tag)
-        If testFInode Is Nothing Then
+        Dim foundNode = AdvTree_KNTree.FindNodeByName(n.Tag)
+        If foundNode Is Nothing Then
             Return False
         Else
             Return True

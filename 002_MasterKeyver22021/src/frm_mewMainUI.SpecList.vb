@@ -20,7 +20,7 @@ Partial Public Class frm_mewMainUI
 
             Me.AdvTree_SpecList.Nodes.Add(newNode)
             Try
-                Dim needToUpdort As Boolean = False
+                Dim needToUpdate As Boolean = False
                 If _
                     My.Settings.sUserName = "" Or My.Settings.sPassword = "" Then
                     Dim psw As New frm_settings()
@@ -51,7 +51,7 @@ Partial Public Class frm_mewMainUI
                     ' before the connector is started.
                     Dim xSW = New IO.StreamWriter(SharedVars.docKNPathLoc, False)
                     xSW.Close()
-                    needToUpdort = True
+                    needToUpdate = True
                 End If
 
                 Dim exe As String = My.Settings.sInstallFolder & SharedVars.revitVer
@@ -185,7 +185,7 @@ Partial Public Class frm_mewMainUI
                 End If
 
                 If _
-                    needToUpdort Then
+                    needToUpdate Then
                     ' Changes to the model run through the external event, not from this form.
                     ' This happens only when a new keynote file was created above.
                     handler.bttonClick = "PostCommand"
