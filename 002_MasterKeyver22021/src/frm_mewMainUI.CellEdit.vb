@@ -171,16 +171,16 @@ Partial Public Class frm_mewMainUI
                 e.Cell.Parent.Cells(2).Text = e.Cell.Parent.Cells(2).Text.Replace("</strike></i></font>", "")
                 e.Cancel = True
                 Dim editG As cl_kn_NextGenDoc = e.Cell.Parent.Tag
-                Dim FIG As New cl_kn_NextGenDoc
-                FIG.KeynoteDeleted = False
-                FIG.KeynoteGUID = editG.KeynoteGUID
-                FIG.KeynoteNo = editG.KeynoteNo
-                FIG.KeynoteParant = editG.KeynoteParant
-                FIG.KeynoteText = editG.KeynoteText
-                FIG.KeynoteType = editG.KeynoteType
-                e.Cell.Parent.Tag = FIG
+                Dim reinstatedKN As New cl_kn_NextGenDoc
+                reinstatedKN.KeynoteDeleted = False
+                reinstatedKN.KeynoteGUID = editG.KeynoteGUID
+                reinstatedKN.KeynoteNo = editG.KeynoteNo
+                reinstatedKN.KeynoteParant = editG.KeynoteParant
+                reinstatedKN.KeynoteText = editG.KeynoteText
+                reinstatedKN.KeynoteType = editG.KeynoteType
+                e.Cell.Parent.Tag = reinstatedKN
                 editedCell = e.Cell.Parent.Cells(2)
-                editedCellGUID = FIG.KeynoteGUID
+                editedCellGUID = reinstatedKN.KeynoteGUID
                 setNodeInfoDeleted(e.Cell.Parent, False)
                 e.Cell.Parent.Cells.Remove(e.Cell)
                 BGWType = 3
@@ -365,9 +365,9 @@ Partial Public Class frm_mewMainUI
                 editedCell = eNode.Cells(2)
                 eNode.Cells(2).Text = txtFormater(eNode.Cells(2).Text)
 
-                Dim ngg2 As cl_kn_NextGenDoc = eNode.Tag
-                editedCellGUID = ngg2.KeynoteGUID
-                ngg2.KeynoteText = eNode.Cells(2).Text
+                Dim editedKN As cl_kn_NextGenDoc = eNode.Tag
+                editedCellGUID = editedKN.KeynoteGUID
+                editedKN.KeynoteText = eNode.Cells(2).Text
             End If
 
             BGWType = 3
@@ -380,7 +380,7 @@ Partial Public Class frm_mewMainUI
 #Region "Live M.K. Doc Change Code"
     ''' <summary>
     ''' Runs off the UI thread. A small download supplies the server's DateUpdated, and the full
-    ''' keynote download runs only when that differs from the local stamp. If TrueFalseFirstSet
+    ''' keynote download runs only when that differs from the local stamp. If checkSucceeded
     ''' comes back False, the periodic check stops.
     ''' </summary>
     Private Sub BackgroundWorker2_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker2.DoWork
@@ -392,9 +392,9 @@ Partial Public Class frm_mewMainUI
             Dim nGUID = readPGUIDData(pName)
             If nGUID Is Nothing = False Then
                 Dim Directory = My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & RevitInstanceGUID.Replace(" ", "*")
-                Dim TrueFalseFirstSet As Boolean
+                Dim checkSucceeded As Boolean
 
-                If downloadNextGenProjectKNSmall(nGUID, TrueFalseFirstSet) = True Then
+                If downloadNextGenProjectKNSmall(nGUID, checkSucceeded) = True Then
                     Dim xDoc As XElement = XElement.Load(Directory & "\updatedCheck-" & nGUID & ".xml")
                     ' Set only after the small download succeeds. Otherwise the previous value
                     ' stays and is compared again on completion.
@@ -406,7 +406,7 @@ Partial Public Class frm_mewMainUI
                     End If
                 End If
 
-                If TrueFalseFirstSet = False Then Timer_RefreshCheck.Stop()
+                If checkSucceeded = False Then Timer_RefreshCheck.Stop()
             End If
         End If
     End Sub

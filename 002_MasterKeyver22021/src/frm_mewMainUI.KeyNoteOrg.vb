@@ -73,48 +73,48 @@ Partial Public Class frm_mewMainUI
                         If parSection.KeynoteType = "WS" Then
                             ' An empty child gives a worksection's child node an expand arrow, so
                             ' BeforeExpand fires again for it and fills it.
-                            Dim pictureNode = New Node
-                            snode.Nodes.Add(pictureNode)
+                            Dim placeholderNode = New Node
+                            snode.Nodes.Add(placeholderNode)
                         End If
                         snode.Tag = section
-                        Dim stas = ""
-                        formatNodeTxt(snode, stas)
+                        Dim status = ""
+                        formatNodeTxt(snode, status)
 
                         ' Only these four statuses get the "Status:" prefix; any other value is
                         ' appended as it comes back.
-                        If stas = "Out of Sync" Then
-                            stas = "   Status: " & stas
-                        ElseIf stas = "In Sync" Then
-                            stas = "   Status: " & stas
-                        ElseIf stas = "Duplicate Worksection" Then
-                            stas = "   Status: " & stas
-                        ElseIf stas = "Keynote Deleted" Then
-                            stas = "   Status: " & stas
+                        If status = "Out of Sync" Then
+                            status = "   Status: " & status
+                        ElseIf status = "In Sync" Then
+                            status = "   Status: " & status
+                        ElseIf status = "Duplicate Worksection" Then
+                            status = "   Status: " & status
+                        ElseIf status = "Keynote Deleted" Then
+                            status = "   Status: " & status
                         End If
                         Dim tp As New NodeSuperTooltipProvider(snode)
                         section.superToolTipProv = tp
                         If parSection.KeynoteType = "Clause" Or parSection.KeynoteType = "UserRoot" Then
                             Try
-                                Dim stad = section.dateModified
+                                Dim dateText = section.dateModified
                                 ' A value like "yyyy-MM-ddTHH:mm:ss+hh:mm" becomes "yyyy-MM-dd
                                 ' HH:mm:ss"; every "T" is replaced, and the offset is cut at the
                                 ' first "+".
-                                stad = stad.Replace("T", " ")
-                                Dim stadI = stad.IndexOf("+")
-                                If stadI > -1 Then
-                                    stad = stad.Remove(stadI)
+                                dateText = dateText.Replace("T", " ")
+                                Dim offsetIndex = dateText.IndexOf("+")
+                                If offsetIndex > -1 Then
+                                    dateText = dateText.Remove(offsetIndex)
                                 End If
 
 
-                                SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & stad & stas, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003))
+                                SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & dateText & status, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003))
                             Catch ex As Exception
                                 ' If the date cannot be reshaped, for instance when dateModified
                                 ' is Nothing, the tooltip shows it unchanged.
-                                SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & section.dateModified & stas, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003))
+                                SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & section.dateModified & status, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003))
                             End Try
                         Else
-                            Dim fsss As System.Drawing.Size
-                            SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & section.dateModified & stas, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003, True, False, fsss))
+                            Dim customSize As System.Drawing.Size
+                            SuperTooltip1.SetSuperTooltip(tp, New SuperTooltipInfo(section.KeynoteNo, "  " & SharedCode.PersonModified(section.PersonModified) & " - " & section.dateModified & status, section.KeynoteText, My.Resources.MasterKeyIconS, Nothing, eTooltipColor.Office2003, True, False, customSize))
                         End If
                         snode.Tag = section
 
@@ -393,18 +393,18 @@ Partial Public Class frm_mewMainUI
                                         ' "_4." and the new clause number, e.g. "F" and "10" with
                                         ' clause "15" give "F10_4.15".
                                         SharedVars.clausestoBeUpdated.Add(nM(1) + nM(2) + "_4." + cL(1))
-                                        ' noTxtnew is True when the text changed too; it selects
+                                        ' textChanged is True when the text changed too; it selects
                                         ' "UpdateNoTxt" over "UpdateNo", and the third entry then
                                         ' holds the new raw text instead of "".
-                                        Dim noTxtnew As Boolean = False
+                                        Dim textChanged As Boolean = False
                                         If CL_Text <> SharedCode.txtFormater(cL(2)) Then
                                             SharedVars.clausestoBeUpdated.Add(cL(2))
-                                            noTxtnew = True
+                                            textChanged = True
                                         Else
                                             SharedVars.clausestoBeUpdated.Add("")
                                         End If
                                         SharedVars.clausestoBeUpdated.Add("Clause")  ' Is it workset or clause?
-                                        If noTxtnew = False Then
+                                        If textChanged = False Then
                                             SharedVars.clausestoBeUpdated.Add("UpdateNo") ' Delete or update?
                                         Else
                                             SharedVars.clausestoBeUpdated.Add("UpdateNoTxt") ' Delete or update?

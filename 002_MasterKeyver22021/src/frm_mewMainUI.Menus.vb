@@ -102,19 +102,19 @@ Partial Public Class frm_mewMainUI
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
         wasReloadSucessfull = True
-        Dim LoadProjRb1Click = readPGUIDData("")
-        Logger("Project guid => " & LoadProjRb1Click)
+        Dim projectGUID = readPGUIDData("")
+        Logger("Project guid => " & projectGUID)
         Dim b As Boolean
         ' With no project GUID nothing is downloaded, but the palette is still rebuilt from the
         ' keynotes already in memory.
-        If LoadProjRb1Click IsNot Nothing Then
-            b = downloadNextGenProjectKN(LoadProjRb1Click)
+        If projectGUID IsNot Nothing Then
+            b = downloadNextGenProjectKN(projectGUID)
             If b = True Then
                 Logger("Downloaded Project")
                 ' The keynote list is replaced only after a successful download; a failed download
                 ' keeps the previous list.
                 kn_NextGenDoc.Clear()
-                kn_NextGenDoc = get_KN_NextGenDoc(LoadProjRb1Click)
+                kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
             End If
         End If
         ' Expanded nodes are recorded before the palette is rebuilt and restored after it, so the
@@ -223,7 +223,7 @@ Partial Public Class frm_mewMainUI
         End If
         Dim currentNode As Node = AdvTree_KNTree.SelectedNode
 
-        Dim FeetCell As Cell = currentNode.Cells(2)
+        Dim TextCell As Cell = currentNode.Cells(2)
         Dim NumCell As Cell = currentNode.Cells(1)
         ' Both upper- and lower-case forms of the blue and #FC973D tags are removed. Doubled
         ' ampersands are collapsed and the doubled red bold-italic wrapper is stripped before the
@@ -271,12 +271,12 @@ Partial Public Class frm_mewMainUI
             Dim parts() As String = Split(result, "*", 2)
 
             Dim newNumCell As String = parts(0)
-            Dim newFeetCell As String = parts(1)
+            Dim newTextCell As String = parts(1)
 
             Dim currentKNitem As cl_kn_NextGenDoc = currentNode.Tag
-            currentKNitem.KeynoteText = newFeetCell
+            currentKNitem.KeynoteText = newTextCell
             currentKNitem.KeynoteNo = newNumCell
-            FeetCell.Text = newFeetCell
+            TextCell.Text = newTextCell
             NumCell.Text = newNumCell
             editedCell = currentNode.Cells(2)
             ' The cell text is reformatted after the first assignment. The keynote is then written
@@ -502,15 +502,15 @@ Partial Public Class frm_mewMainUI
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
         wasReloadSucessfull = True
-        Dim LoadProjRb1Click = readPGUIDData("")
-        Logger("Project guid => " & LoadProjRb1Click)
+        Dim projectGUID = readPGUIDData("")
+        Logger("Project guid => " & projectGUID)
         Dim b As Boolean
-        If LoadProjRb1Click IsNot Nothing Then
-            b = downloadNextGenProjectKN(LoadProjRb1Click)
+        If projectGUID IsNot Nothing Then
+            b = downloadNextGenProjectKN(projectGUID)
             If b = True Then
                 Logger("Downloaded Project")
                 kn_NextGenDoc.Clear()
-                kn_NextGenDoc = get_KN_NextGenDoc(LoadProjRb1Click)
+                kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
             End If
         End If
         getExpandedNodes()
