@@ -304,28 +304,28 @@ Partial Public Class frm_mewMainUI
             Dim ReadUserText As Boolean = False
 
 
-            Dim readsomething As StreamReader = New StreamReader(docKNPathLoc)
-            Dim needstoReadLine As String = readsomething.ReadLine()
-            While (needstoReadLine IsNot Nothing)
+            Dim knReader As StreamReader = New StreamReader(docKNPathLoc)
+            Dim knLine As String = knReader.ReadLine()
+            While (knLine IsNot Nothing)
 
                 If ReadUserText Then
                     ' customClausesToBeKept is declared without an instance and must be created
                     ' before this runs.
-                    customClausesToBeKept.Add(needstoReadLine)
+                    customClausesToBeKept.Add(knLine)
                 End If
 
                 ' The marker line itself is not collected, because the add runs before this check.
                 ' A repeated marker clears the list, so only lines after the last marker are kept.
-                If needstoReadLine = "#User Specific Keynotes" Then
+                If knLine = "#User Specific Keynotes" Then
                     ReadUserText = True
                     customClausesToBeKept.Clear()
                 End If
 
-                needstoReadLine = readsomething.ReadLine()
+                knLine = knReader.ReadLine()
 
             End While
 
-            readsomething.Close()
+            knReader.Close()
         End If
     End Sub
     Public Function readPIGUID() As String
