@@ -34,9 +34,9 @@ Partial Public Class frm_mewMainUI
     Public Function Application_DocumentSyncingWithCentral(sender As Object, args As Autodesk.Revit.DB.Events.DocumentSynchronizingWithCentralEventArgs)
         ' RelinquishOptions(True) relinquishes everything. Adding CheckedOutElements means every
         ' synchronisation started while this panel is loaded also gives up borrowed elements.
-        Dim relinquisenleishOp As RelinquishOptions = New RelinquishOptions(True)
-        relinquisenleishOp.CheckedOutElements = True
-        args.Options.SetRelinquishOptions(relinquisenleishOp)
+        Dim relinquishOp As RelinquishOptions = New RelinquishOptions(True)
+        relinquishOp.CheckedOutElements = True
+        args.Options.SetRelinquishOptions(relinquishOp)
     End Function
 
     Private Sub frm_mewMainUI_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
@@ -52,8 +52,6 @@ Partial Public Class frm_mewMainUI
             ExEvent = ExternalEvent.Create(handler)
             handlerPlaceKeynote = New ExtEventPlaceKeynote()
             ExEventPlaceKeynote = ExternalEvent.Create(handlerPlaceKeynote)
-
-            Dim scriptItem As ResultItem = New ResultItem()
 
             ' Publishes this form instance for code outside the form.
             sharedFrm = Me
@@ -132,13 +130,13 @@ Partial Public Class frm_mewMainUI
             Dim projectGUID As String
 
             Dim PrevActiveDoc As Document = args.PreviousActiveView.Document
-            Dim LinkActivedoc As Document = args.CurrentActiveView.Document
+            Dim CurrentActiveDoc As Document = args.CurrentActiveView.Document
 
             ' Any failure, such as a previous view or document that cannot be read, returns False.
             ' The caller then treats the activation as a switch to a different project.
-            Dim ProjectkeynoteGUIDActive As String = readPGUIDDataFromNamedDoc(PrevActiveDoc)
-            projectGUID = readPGUIDDataFromNamedDoc(LinkActivedoc)
-            If ProjectkeynoteGUIDActive <> projectGUID Then
+            Dim prevProjectGUID As String = readPGUIDDataFromNamedDoc(PrevActiveDoc)
+            projectGUID = readPGUIDDataFromNamedDoc(CurrentActiveDoc)
+            If prevProjectGUID <> projectGUID Then
                 Return False
             End If
 
@@ -210,8 +208,8 @@ Partial Public Class frm_mewMainUI
                         ' set from the same DateUpdated value, so the cache counts as current.
                         If System.IO.File.Exists(tempFldpath + "\full_" + projectGUID + ".xml") Then
                             Dim xmlStateDoc_1 As XElement = XElement.Load(tempFldpath + "\updatedCheck-" + projectGUID + ".xml")
-                            mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
-                            mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
+                            mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
+                            mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
                             kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
 
                         Else
@@ -223,8 +221,8 @@ Partial Public Class frm_mewMainUI
                             If downloadNextGenProjectKN(projectGUID) = True Then
                                 If downloadNextGenProjectKNSmall(projectGUID, smallDownloadFlag) Then
                                     Dim xmlStateDoc_1 As XElement = XElement.Load(tempFldpath + "\updatedCheck-" + projectGUID + ".xml")
-                                    mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
-                                    mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value.ToString
+                                    mk_ServerSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
+                                    mk_LocalSideDataUpdated = xmlStateDoc_1.Element("DateUpdated").Value
                                     kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
 
 
@@ -306,28 +304,28 @@ Partial Public Class frm_mewMainUI
             Dim ReadUserText As Boolean = False
 
 
-            Dim readsomething As StreamReader = New StreamReader(docKNPathLoc)
-            Dim needstoReadLine As String = readsomething.ReadLine()
-            While (needstoReadLine IsNot Nothing)
+            Dim knReader As StreamReader = New StreamReader(docKNPathLoc)
+            Dim knLine As String = knReader.ReadLine()
+            While (knLine IsNot Nothing)
 
                 If ReadUserText Then
                     ' customClausesToBeKept is declared without an instance and must be created
                     ' before this runs.
-                    customClausesToBeKept.Add(needstoReadLine)
+                    customClausesToBeKept.Add(knLine)
                 End If
 
                 ' The marker line itself is not collected, because the add runs before this check.
                 ' A repeated marker clears the list, so only lines after the last marker are kept.
-                If needstoReadLine = "#User Specific Keynotes" Then
+                If knLine = "#User Specific Keynotes" Then
                     ReadUserText = True
                     customClausesToBeKept.Clear()
                 End If
 
-                needstoReadLine = readsomething.ReadLine()
+                knLine = knReader.ReadLine()
 
             End While
 
-            readsomething.Close()
+            knReader.Close()
         End If
     End Sub
     Public Function readPIGUID() As String
@@ -605,8 +603,8 @@ Partial Public Class frm_mewMainUI
                                         Next
                                     End If
                                 Catch ex As Exception
-                                    MsgBox(ex.Message.ToString)
-                                    MsgBox(ex.StackTrace.ToString)
+                                    MsgBox(ex.Message)
+                                    MsgBox(ex.StackTrace)
                                     Return False
                                 End Try
 

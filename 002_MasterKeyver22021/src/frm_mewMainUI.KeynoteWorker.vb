@@ -131,18 +131,18 @@ Partial Public Class frm_mewMainUI
                             MsgBox("Failed")
 
                         End If
-                        Dim PGUIDStr As String = ""
-                        SharedCode.readPGUIDData(PGUIDStr)
-                        Me.Invoke(New MethodInvoker(Sub() LabelX1.Text = PGUIDStr))
+                        Dim projectName As String = ""
+                        SharedCode.readPGUIDData(projectName)
+                        Me.Invoke(New MethodInvoker(Sub() LabelX1.Text = projectName))
 
-                        ' The resource change runs only after a successful reload. PGUIDStr from
+                        ' The resource change runs only after a successful reload. projectName from
                         ' readPGUIDData is passed as the project name.
                         If SharedVars.wasReloadSucessfull Then
                             'Manage resource file
                             progressMessageTxt = "Changing Resource."
                             BackgroundWorker1.ReportProgress(0)
                             SharedVars.SharedBol = True
-                            handler.ProjectName = PGUIDStr
+                            handler.ProjectName = projectName
                             handler.bttonClick = "changeResource"
                             ExEvent.Raise()
 
@@ -169,7 +169,7 @@ Partial Public Class frm_mewMainUI
                             waitCount += 1
                         End While
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
+                        MsgBox(ex.Message & ex.StackTrace)
                         e.Result = ex.Message & "|MasterKey Error"
                     End Try
 
@@ -199,32 +199,32 @@ Partial Public Class frm_mewMainUI
 
 
                     Catch ex As Exception
-                        MsgBox(ex.Message.ToString & ex.StackTrace.ToString)
+                        MsgBox(ex.Message & ex.StackTrace)
                     End Try
 
                     'Upload edited keynote
                 ElseIf BGWType = 3 Then
                     progressMessageTxt = "Uploading Keynote to NextGen Server."
                     BackgroundWorker1.ReportProgress(0)
-                    Dim PGUIDStr As String = ""
-                    If createCBICustomXMLData(editedCell, readPGUIDData(PGUIDStr), Nothing) = True Then
+                    Dim projectName As String = ""
+                    If createCBICustomXMLData(editedCell, readPGUIDData(projectName), Nothing) = True Then
                         If SharedCode.uploadloadCBIKNInfo = True Then
 
                             'Update the kn_NextGenDoc object to reflect the changes
-                            Dim tictBoxNode = CType(editedCell.Parent.Parent, Node)
-                            Dim CBINode As cl_kn_NextGenDoc = CType(tictBoxNode.Tag, cl_kn_NextGenDoc)
+                            Dim groupNode = editedCell.Parent.Parent
+                            Dim CBINode As cl_kn_NextGenDoc = CType(groupNode.Tag, cl_kn_NextGenDoc)
                             Dim editedNode As Node = editedCell.Parent
                             Dim editedKN As cl_kn_NextGenDoc = CType(editedNode.Tag, cl_kn_NextGenDoc)
 
-                            Dim nodeNxtGenDocGUID As String = DirectCast(tictBoxNode.Tag, cl_kn_NextGenDoc).KeynoteGUID
+                            Dim nodeNxtGenDocGUID As String = DirectCast(groupNode.Tag, cl_kn_NextGenDoc).KeynoteGUID
 
                             Dim xmlDoc As New XmlDocument
                             ' The return file sits in the temp masterKey folder named after
                             ' RevitInstanceGUID, with each space replaced by "*".
-                            Dim xmlfile As String = My.Computer.FileSystem.SpecialDirectories.Temp &
+                            Dim xmlFolder As String = My.Computer.FileSystem.SpecialDirectories.Temp &
                                 "\masterKey\" & SharedVars.RevitInstanceGUID.Replace(" ", "*")
                             Dim CBICustomAddList As New List(Of cl_kn_NextGenDoc)
-                            xmlDoc.Load(xmlfile & "\CBIKeyNoteReturn.xml")
+                            xmlDoc.Load(xmlFolder & "\CBIKeyNoteReturn.xml")
 
                             Dim xmlNodeList As XmlNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Specification")
                             ' Each Specification node overwrites both dates, so the last one wins,
@@ -236,7 +236,7 @@ Partial Public Class frm_mewMainUI
 
                             ' Project keynotes are matched by keynote ID. Any other group is
                             ' treated as a CBI clause matched by its GUID.
-                            If tictBoxNode.Name.ToLower = "project keynotes" Then
+                            If groupNode.Name.ToLower = "project keynotes" Then
                                 Try
                                     xmlNodeList = xmlDoc.DocumentElement.SelectNodes("/SynchKeynotesUpResponse/SynchKeynotesUp/Keynotes_Custom/Keynote_Custom")
                                     For Each kNode As XmlNode In xmlNodeList
@@ -258,15 +258,15 @@ Partial Public Class frm_mewMainUI
                                             editedNode.Tag = tempNxtGen
 
                                             'Check whether the kn_NextGenDoc already holds the keynote
-                                            Dim lockedKeynoteList As IEnumerable(Of cl_kn_NextGenDoc) =
+                                            Dim existingKeynoteList As IEnumerable(Of cl_kn_NextGenDoc) =
                                                 From qNxtNode In SharedVars.kn_NextGenDoc
                                                 Where qNxtNode.KeynoteGUID = editedKN.KeynoteGUID
                                                 Select qNxtNode
                                             ' If the edited keynote's GUID is already there, that
                                             ' entry gets its deleted flag updated, and nothing is
                                             ' added.
-                                            If lockedKeynoteList.Count > 0 Then
-                                                For Each nextGenNode As cl_kn_NextGenDoc In lockedKeynoteList
+                                            If existingKeynoteList.Count > 0 Then
+                                                For Each nextGenNode As cl_kn_NextGenDoc In existingKeynoteList
                                                     If nextGenNode.KeynoteGUID = editedKN.KeynoteGUID Then
                                                         nextGenNode.KeynoteDeleted = kNode.SelectSingleNode("IsDeleted_Custom").InnerText
 
@@ -303,8 +303,8 @@ Partial Public Class frm_mewMainUI
                                             tempNxtGen.KeynoteText = SharedCode.txtFormater(kNode.SelectSingleNode("KeynoteText").InnerText)
                                             tempNxtGen.KeynoteType = "CBICustom"
                                             tempNxtGen.KeynoteDeleted = kNode.SelectSingleNode("IsDeleted").InnerText
-                                            tempNxtGen.dateModified = kNode.SelectSingleNode("DateLastUpdated").InnerText.ToString
-                                            tempNxtGen.PersonModified = kNode.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText.ToString
+                                            tempNxtGen.dateModified = kNode.SelectSingleNode("DateLastUpdated").InnerText
+                                            tempNxtGen.PersonModified = kNode.SelectSingleNode("PeopleGUID_UpdatedBy").InnerText
                                             CBICustomAddList.Add(tempNxtGen)
                                         Next
                                         Exit For
@@ -326,11 +326,10 @@ Partial Public Class frm_mewMainUI
                                     SharedVars.kn_NextGenDoc.Add(ctb)
                                 Next
                             End If
-                            Dim cbiNode1 As Node = tictBoxNode
                             ' Collapsing and then expanding makes the node redraw its children
                             ' from the updated data.
-                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Collapse()))
-                            Me.Invoke(New MethodInvoker(Sub() cbiNode1.Expand()))
+                            Me.Invoke(New MethodInvoker(Sub() groupNode.Collapse()))
+                            Me.Invoke(New MethodInvoker(Sub() groupNode.Expand()))
                         End If
                     End If
 

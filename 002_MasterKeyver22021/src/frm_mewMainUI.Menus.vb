@@ -79,8 +79,8 @@ Partial Public Class frm_mewMainUI
         Catch ex As Exception
             If client IsNot Nothing Then client.Abort()
 
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
 
         MsgBox("done")
@@ -102,19 +102,19 @@ Partial Public Class frm_mewMainUI
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
         wasReloadSucessfull = True
-        Dim LoadProjRb1Click = readPGUIDData("")
-        Logger("Project guid => " & LoadProjRb1Click)
+        Dim projectGUID = readPGUIDData("")
+        Logger("Project guid => " & projectGUID)
         Dim b As Boolean
         ' With no project GUID nothing is downloaded, but the palette is still rebuilt from the
         ' keynotes already in memory.
-        If LoadProjRb1Click IsNot Nothing Then
-            b = downloadNextGenProjectKN(LoadProjRb1Click)
+        If projectGUID IsNot Nothing Then
+            b = downloadNextGenProjectKN(projectGUID)
             If b = True Then
                 Logger("Downloaded Project")
                 ' The keynote list is replaced only after a successful download; a failed download
                 ' keeps the previous list.
                 kn_NextGenDoc.Clear()
-                kn_NextGenDoc = get_KN_NextGenDoc(LoadProjRb1Click)
+                kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
             End If
         End If
         ' Expanded nodes are recorded before the palette is rebuilt and restored after it, so the
@@ -223,7 +223,7 @@ Partial Public Class frm_mewMainUI
         End If
         Dim currentNode As Node = AdvTree_KNTree.SelectedNode
 
-        Dim FeetCell As Cell = currentNode.Cells(2)
+        Dim TextCell As Cell = currentNode.Cells(2)
         Dim NumCell As Cell = currentNode.Cells(1)
         ' Both upper- and lower-case forms of the blue and #FC973D tags are removed. Doubled
         ' ampersands are collapsed and the doubled red bold-italic wrapper is stripped before the
@@ -271,12 +271,12 @@ Partial Public Class frm_mewMainUI
             Dim parts() As String = Split(result, "*", 2)
 
             Dim newNumCell As String = parts(0)
-            Dim newFeetCell As String = parts(1)
+            Dim newTextCell As String = parts(1)
 
             Dim currentKNitem As cl_kn_NextGenDoc = currentNode.Tag
-            currentKNitem.KeynoteText = newFeetCell
+            currentKNitem.KeynoteText = newTextCell
             currentKNitem.KeynoteNo = newNumCell
-            FeetCell.Text = newFeetCell
+            TextCell.Text = newTextCell
             NumCell.Text = newNumCell
             editedCell = currentNode.Cells(2)
             ' The cell text is reformatted after the first assignment. The keynote is then written
@@ -364,7 +364,7 @@ Partial Public Class frm_mewMainUI
 
         ' The cell count is the deleted flag here. Exactly 3 cells means a live keynote. Any other
         ' count is treated as deleted, so only Reinstate is offered.
-        If CBool(curentNode.Cells.Count = 3) Then
+        If curentNode.Cells.Count = 3 Then
 
             ReinstateToolStripMenuItem.Enabled = False
             DeleteToolStripMenuItem.Enabled = True
@@ -381,18 +381,18 @@ Partial Public Class frm_mewMainUI
 
     Private Sub Btn_Linked_Click(sender As Object, e As EventArgs) Handles Btn_Linked.Click
         If wasReloadSucessfull = True Then
-            Dim result As DialogResult = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             Dim kbPub As KeynoteTable = KeynoteTable.GetKeynoteTable(cDoc)
             Dim wasCheckedoutByother As String = ""
             ' The name of the user who holds the keynote table checkout comes back through
             ' wasCheckedoutByother.
-            Dim stch As CheckoutStatus = WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, kbPub.Id, wasCheckedoutByother)
+            WorksharingUtils.GetCheckoutStatus(formapp.ActiveUIDocument.Document, kbPub.Id, wasCheckedoutByother)
             Dim txt As String = "The MasterKey Addin and NextGen2 server are currently out of synchronisation and you may note that parts of the Revit and MasterKey keynotes do not current match." & vbCrLf
             txt += vbCrLf & "This is because user – " & wasCheckedoutByother & " currently owns the central model keynote table and other team members cannot write to it until it is released." & vbCrLf
             txt += vbCrLf & "However, MasterKey continues to allow you to add, edit and place keynotes as it will save your changes and then update them to the project models and drawing views when you complete a save to central." & vbCrLf
             txt += vbCrLf & "Please save to central at regular intervals to safeguard your work."
-            Dim result As DialogResult = MessageBox.Show(txt, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(txt, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
     End Sub
@@ -502,15 +502,15 @@ Partial Public Class frm_mewMainUI
         getProjectListFromNextGen(False)
         manRefreshBtnClick = True
         wasReloadSucessfull = True
-        Dim LoadProjRb1Click = readPGUIDData("")
-        Logger("Project guid => " & LoadProjRb1Click)
+        Dim projectGUID = readPGUIDData("")
+        Logger("Project guid => " & projectGUID)
         Dim b As Boolean
-        If LoadProjRb1Click IsNot Nothing Then
-            b = downloadNextGenProjectKN(LoadProjRb1Click)
+        If projectGUID IsNot Nothing Then
+            b = downloadNextGenProjectKN(projectGUID)
             If b = True Then
                 Logger("Downloaded Project")
                 kn_NextGenDoc.Clear()
-                kn_NextGenDoc = get_KN_NextGenDoc(LoadProjRb1Click)
+                kn_NextGenDoc = get_KN_NextGenDoc(projectGUID)
             End If
         End If
         getExpandedNodes()

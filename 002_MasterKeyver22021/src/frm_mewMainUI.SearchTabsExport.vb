@@ -83,8 +83,8 @@ Partial Public Class frm_mewMainUI
     Private Function doesPNode(n As Node) As Boolean
         ' The node's Tag is used as the name to look up. The result is True only if a node with
         ' that name exists in AdvTree_KNTree.
-        Dim testFInode = AdvTree_KNTree.FindNodeByName(n.Tag)
-        If testFInode Is Nothing Then
+        Dim foundNode = AdvTree_KNTree.FindNodeByName(n.Tag)
+        If foundNode Is Nothing Then
             Return False
         Else
             Return True
@@ -259,7 +259,6 @@ Partial Public Class frm_mewMainUI
         If saveFileDialog1.ShowDialog Then
 
             Dim sfilepath As String = Nothing
-            Dim fn As String = Nothing
 
             sfilepath = saveFileDialog1.FileName
 
@@ -304,7 +303,6 @@ Partial Public Class frm_mewMainUI
 
 
             Dim sfilepath As String = Nothing
-            Dim fn As String = Nothing
 
             sfilepath = saveFileDialog1.FileName
 
@@ -347,16 +345,16 @@ Partial Public Class frm_mewMainUI
         SuperTabControl1.Location = New System.Drawing.Point(2, 28 * scale)
         ResizeControls()
         If LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim pGUID As String = ""
-            Dim sName = SharedCode.readPGUIDData(pGUID)
-            If Not sName Is Nothing Then
-                LabelX1.Text = pGUID
+            Dim pName As String = ""
+            Dim pGUID = SharedCode.readPGUIDData(pName)
+            If Not pGUID Is Nothing Then
+                LabelX1.Text = pName
             End If
         Else
-            Dim wsGUID As String = ""
-            Dim wsName = SharedCode.readPGUIDData(wsGUID)
-            If Not wsName Is Nothing Then
-                LabelX1.Text = wsGUID
+            Dim wsName As String = ""
+            Dim wsGUID = SharedCode.readPGUIDData(wsName)
+            If Not wsGUID Is Nothing Then
+                LabelX1.Text = wsName
             End If
         End If
         ' With no user name set, the settings form runs first. If it returns False, the background
@@ -390,10 +388,10 @@ Partial Public Class frm_mewMainUI
         ' puts the tabs at y = 84.
         SuperTabControl1.Location = New System.Drawing.Point(2, 56 * scale)
         ResizeControls()
-        Dim wsGUID As String = ""
-        Dim wsName = SharedCode.readPGUIDData(wsGUID)
-        If Not wsName Is Nothing Then
-            LabelX1.Text = wsGUID
+        Dim wsName As String = ""
+        Dim wsGUID = SharedCode.readPGUIDData(wsName)
+        If Not wsGUID Is Nothing Then
+            LabelX1.Text = wsName
         End If
         ' The expanded nodes are recorded before the tree is cleared, so
         ' refreshCurrentlyExpandedNodes can restore them after the rebuild.
@@ -426,18 +424,18 @@ Partial Public Class frm_mewMainUI
 
         ' The label is overwritten only when readPGUIDData returns something other than Nothing.
         If LabelX1.Text = "Project Unassigned to Specification" Then
-            Dim pGUID As String = ""
-            If Not SharedCode.readPGUIDData(pGUID) Is Nothing Then
-                Dim pGUID2 As String = ""
-                SharedCode.readPGUIDData(pGUID2)
-                LabelX1.Text = pGUID2
+            Dim pName As String = ""
+            If Not SharedCode.readPGUIDData(pName) Is Nothing Then
+                Dim pName2 As String = ""
+                SharedCode.readPGUIDData(pName2)
+                LabelX1.Text = pName2
             End If
         Else
-            Dim wsGUID As String = ""
-            If Not SharedCode.readPGUIDData(wsGUID) Is Nothing Then
-                Dim wsGUID2 As String = ""
-                SharedCode.readPGUIDData(wsGUID2)
-                LabelX1.Text = wsGUID2
+            Dim wsName As String = ""
+            If Not SharedCode.readPGUIDData(wsName) Is Nothing Then
+                Dim wsName2 As String = ""
+                SharedCode.readPGUIDData(wsName2)
+                LabelX1.Text = wsName2
             End If
         End If
     End Sub
@@ -491,7 +489,7 @@ Partial Public Class frm_mewMainUI
 
     Private Sub ProgressBarX1_MouseClick(sender As Object, e As MouseEventArgs) Handles ProgressBarX1.MouseClick
         If SharedVars.wasReloadSucessfull Then
-            Dim dg As DialogResult = MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("MasterKey and NextGen2 are in sync and linked sucessfully with each other.", "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
 
             Dim ktable As KeynoteTable = KeynoteTable.GetKeynoteTable(SharedCode.get_cDoc())
@@ -502,10 +500,10 @@ Partial Public Class frm_mewMainUI
 
             ' GetCheckoutStatus writes the name of the owning user into OwnedbyUser. That name is
             ' spliced between S1 and S2.
-            Dim cStatus = WorksharingUtils.GetCheckoutStatus(SharedVars.formapp.ActiveUIDocument.Document, ktable.Id, OwnedbyUser)
+            WorksharingUtils.GetCheckoutStatus(SharedVars.formapp.ActiveUIDocument.Document, ktable.Id, OwnedbyUser)
             Dim S4 As String = S1 & OwnedbyUser & S2 & S3
 
-            Dim dg As DialogResult = MessageBox.Show(S4, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(S4, "MasterKey Status.", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         End If
 
