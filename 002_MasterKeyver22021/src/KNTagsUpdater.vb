@@ -58,7 +58,7 @@ Public Class KNTagsUpdater
                             ' equal value is set again unchanged. A failed read still lets the Set
                             ' run, and a failed Set moves on to the next parameter.
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140418, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.KEY_VALUE).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -76,7 +76,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140418, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.KEY_VALUE).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 
@@ -85,7 +85,7 @@ Public Class KNTagsUpdater
 
                         Try
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140421, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.KEYNOTE_PARAM).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -100,7 +100,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140421, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.KEYNOTE_PARAM).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 
@@ -108,7 +108,7 @@ Public Class KNTagsUpdater
 
                         Try
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140422, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -123,7 +123,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140422, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 

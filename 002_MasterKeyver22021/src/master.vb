@@ -396,7 +396,7 @@ Public Class ExtApp : Implements IExternalApplication
             ' Matching is by prefix on the dialog id. Each dialog has its own Try so a failure
             ' overriding one does not skip the other, and OverrideResult's return value is logged.
             If args.DialogId.StartsWith("TaskDialog_External_Resource_Missing_Addins") Then
-                Dim result As Boolean = args.OverrideResult(1)
+                Dim result As Boolean = args.OverrideResult(TaskDialogResult.Ok)
                 Logger("Dialog was closed => " + result.ToString)
             End If
 
@@ -407,7 +407,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         Try
             If args.DialogId.StartsWith("TaskDialog_Update_Resource") Then
-                Dim result As Boolean = args.OverrideResult(1001)
+                Dim result As Boolean = args.OverrideResult(TaskDialogResult.CommandLink1)
                 Logger("Dialog TaskDialog_Update_Resource was closed => " + result.ToString)
 
             End If

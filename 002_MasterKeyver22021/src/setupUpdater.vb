@@ -21,7 +21,7 @@ Module setupUpdater
                 ' is not installed.
                 UpdaterRegistry.SetIsUpdaterOptional(updaterId, True)
                 Dim tagsluFilter As ElementFilter
-                tagsluFilter = New ElementCategoryFilter(CType(-2005029, BuiltInCategory))
+                tagsluFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
 
                 ' Fires only when elements of this category are added, never when existing ones
                 ' are edited.
