@@ -33,7 +33,6 @@ Public Class FamilyFixCommand
             sw.Close()
 
             '4. load temp keynotes to doc
-            Dim loadResult As New KeyBasedTreeEntriesLoadResults
             Dim tmpkeyMPath = ModelPathUtils.ConvertUserVisiblePathToModelPath(My.Computer.FileSystem.SpecialDirectories.Temp & "\masterKey\" & SharedVars.RevitInstanceGUID & "\tmpknFile.txt")
 
             Dim KeynotesInTmp As ExternalResourceReference =

@@ -41,7 +41,6 @@ Public Class KNTagsUpdater
                 e = SharedVars.SharedDroppedNode.Tag
 
                 If Not doc.IsFamilyDocument Then
-                    Dim s As String = Nothing
                     ids = data.GetAddedElementIds()
                     SharedVars.timer_attempts = 500
 
@@ -49,8 +48,6 @@ Public Class KNTagsUpdater
                     For Each Id As ElementId In ids
 
                         Dim IndependantTag As Element = doc.GetElement(Id)
-
-                        Dim Trans2 As New Transaction(doc, "Set Keynote")
 
                         Try
                             ' The same steps repeat for three parameters. An empty value is
@@ -168,7 +165,6 @@ Public Class KNTagsUpdater
 
                 ' This branch runs the link data step only, with no keynote applied.
                 If Not doc.IsFamilyDocument Then
-                    Dim s As String = Nothing
                     ids = data.GetAddedElementIds()
 
                     For Each Id As ElementId In ids

@@ -515,12 +515,6 @@ Public Class ExtApp : Implements IExternalApplication
 
         End Try
 
-        'look for missing addins msg closure
-        Dim msgSearchStrings As New List(Of String)
-        msgSearchStrings.Add("Missing")
-        msgSearchStrings.Add("frmClose")
-
-
         SharedVars.isDocOpening = True
 
     End Function
@@ -531,8 +525,6 @@ Public Class ExtApp : Implements IExternalApplication
 
             Logger("Doc Opened => " + args.Document.PathName)
 
-
-            Dim uiApp As Autodesk.Revit.ApplicationServices.Application = TryCast(sender, Autodesk.Revit.ApplicationServices.Application)
 
             Try
 
