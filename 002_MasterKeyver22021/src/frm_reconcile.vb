@@ -211,7 +211,7 @@ Public Class frm_reconcile
                     a1.Text = vp.KeynoteNo
                     Dim a2 As New DevComponents.AdvTree.Cell
                     a2.Text = ""
-                    If vp.KeynoteText <> "" Then a2.Text = " - " & vp.KeynoteText.ToString
+                    If vp.KeynoteText <> "" Then a2.Text = " - " & vp.KeynoteText
                     a1.Editable = False
 
                     ' Under a "WS" parent, the description cell is locked against editing.

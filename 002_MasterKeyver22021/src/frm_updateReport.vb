@@ -120,7 +120,7 @@ Public Class frm_updateReport
 
                     ' Scales the grid width to the printable width. For example, a 200 px column
                     ' in an 800 px grid with 650 px of margin width gives Floor(162.5) = 162.
-                    iTmp = CType(Math.Floor((CType(oColumn.Width, Double) / CType(iTotalWidth, Double) * CType(iTotalWidth, Double) * (CType(e.MarginBounds.Width, Double) / CType(iTotalWidth, Double)))), Integer)
+                    iTmp = CType(Math.Floor(oColumn.Width / iTotalWidth * iTotalWidth * (e.MarginBounds.Width / iTotalWidth)), Integer)
 
                     ' Each pass overwrites this value, so the header height comes from the last
                     ' column's measurement plus 11.

@@ -129,8 +129,8 @@ Public Class ExtApp : Implements IExternalApplication
             createDataSchema()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 
@@ -283,7 +283,7 @@ Public Class ExtApp : Implements IExternalApplication
         SharedVars.debugSW.WriteLine()
         SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().GetName().Version.ToString() & " - MK2016")
         SharedVars.debugSW.WriteLine()
-        SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().Location.ToString)
+        SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().Location)
         SharedVars.debugSW.WriteLine("==============================================")
         SharedVars.debugSW.WriteLine()
         SharedVars.debugSW.Close()
@@ -339,7 +339,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         SharedVars.docPaneID = New DockablePaneId(panelID)
 
-        uiApp.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", CType(mkd_NewUI, IDockablePaneProvider))
+        uiApp.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", mkd_NewUI)
 
         ' the external resource service holds all the references (relative file paths) to external resources
         ' it lets the Revit server host the content of the generic data model on behalf of different 
@@ -402,7 +402,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         Catch ex As Exception
             Logger("Dialog closing failed")
-            Logger(ex.Message.ToString)
+            Logger(ex.Message)
         End Try
 
         Try
@@ -414,7 +414,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         Catch ex As Exception
             Logger("Dialog closing failed")
-            Logger(ex.Message.ToString)
+            Logger(ex.Message)
         End Try
 
     End Sub
@@ -509,7 +509,7 @@ Public Class ExtApp : Implements IExternalApplication
 
             'disable the external resource so it does not interfere with users
             ' while model is loading
-            externalResourceService.RemoveServer(CType(SharedVars.mkServer, Autodesk.Revit.DB.ExternalService.IExternalServer).GetServerId)
+            externalResourceService.RemoveServer(SharedVars.mkServer.GetServerId)
 
         Catch ex As Exception
 
@@ -534,10 +534,10 @@ Public Class ExtApp : Implements IExternalApplication
                 End If
                 'add the server and the link between server and command back to the Revit environment
 
-                externalResourceService.AddServer(CType(SharedVars.mkServer, Autodesk.Revit.DB.ExternalService.IExternalServer))
+                externalResourceService.AddServer(SharedVars.mkServer)
 
             Catch ex As Exception
-                Logger(ex.Message.ToString + vbCrLf + ex.StackTrace.ToString)
+                Logger(ex.Message + vbCrLf + ex.StackTrace)
             End Try
 
             ' Without stored credentials the pane is hidden. This needs SharedVars.formapp from
@@ -552,7 +552,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         Catch ex As Exception
 
-            Logger(ex.Message.ToString + vbCrLf + ex.StackTrace.ToString)
+            Logger(ex.Message + vbCrLf + ex.StackTrace)
             Return Autodesk.Revit.UI.Result.Succeeded
         End Try
     End Function

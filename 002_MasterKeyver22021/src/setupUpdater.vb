@@ -28,7 +28,7 @@ Module setupUpdater
                 UpdaterRegistry.AddTrigger(updaterId, tagsluFilter, Element.GetChangeTypeElementAddition())
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
 
     End Sub
