@@ -22,14 +22,14 @@ Public Class KNParmUpdater
         Try
             If ManRefresh = False Then
                 Dim doc As Document = data.GetDocument()
-                Dim modifiedElementIds1 As ICollection(Of ElementId) = data.GetModifiedElementIds()
-                For Each id As ElementId In modifiedElementIds1
+                Dim modifiedElementIds As ICollection(Of ElementId) = data.GetModifiedElementIds()
+                For Each id As ElementId In modifiedElementIds
                     Dim eKNParameter As Parameter = Nothing
                     ' The element is read from SharedCode.cDoc but written through doc. If the id
-                    ' is not found in cDoc, elukeynote is Nothing and the next line throws. The
+                    ' is not found in cDoc, modifiedElement is Nothing and the next line throws. The
                     ' outer Catch then ends the pass for every remaining id.
-                    Dim elukeynote As Element = SharedCode.cDoc.GetElement(id)
-                    eKNParameter = elukeynote.Parameter(BuiltInParameter.KEYNOTE_PARAM)
+                    Dim modifiedElement As Element = SharedCode.cDoc.GetElement(id)
+                    eKNParameter = modifiedElement.Parameter(BuiltInParameter.KEYNOTE_PARAM)
                     If eKNParameter IsNot Nothing Then
                         Dim labeled_ElementInfo As cl_kn_NextGenDoc = SharedCode.getKNInfoFromElement(id)
                         Try
@@ -57,7 +57,7 @@ Public Class KNParmUpdater
                     ' This check runs even after the keynote branch. An id carrying both
                     ' parameters gets two writes, and the tag data lands last.
                     Dim eORG As Parameter = Nothing
-                    eORG = elukeynote.Parameter(CType(-1140423, BuiltInParameter))
+                    eORG = modifiedElement.Parameter(CType(-1140423, BuiltInParameter))
                     If eORG IsNot Nothing Then
                         ' Only user keynote tags are handled here. Unlike the element branch, a
                         ' failed write has no custom fallback.

@@ -72,9 +72,9 @@ Public Class frm_reconcile
                         gr.Tag = Nothing
                         gr.Tag = (gs(0) & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
                     Else
-                        Dim kne = CType(gr.Tag, ElementId)
+                        Dim rowElementId = CType(gr.Tag, ElementId)
                         gr.Tag = Nothing
-                        gr.Tag = (kne.ToString & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
+                        gr.Tag = (rowElementId.ToString & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
                     End If
 
                 Else
@@ -85,9 +85,9 @@ Public Class frm_reconcile
                             gr.Tag = Nothing
                             gr.Tag = (gs(0) & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
                         Else
-                            Dim kne = CType(gr.Tag, ElementId)
+                            Dim rowElementId = CType(gr.Tag, ElementId)
                             gr.Tag = Nothing
-                            gr.Tag = (kne.ToString & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
+                            gr.Tag = (rowElementId.ToString & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
                         End If
 
                     Else
@@ -100,9 +100,9 @@ Public Class frm_reconcile
                             gr.Tag = Nothing
                             gr.Tag = (gs(0) & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
                         Else
-                            Dim kne = CType(gr.Tag, ElementId)
+                            Dim rowElementId = CType(gr.Tag, ElementId)
                             gr.Tag = Nothing
-                            gr.Tag = (kne.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
+                            gr.Tag = (rowElementId.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
                         End If
 
                     End If

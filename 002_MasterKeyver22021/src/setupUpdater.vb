@@ -20,12 +20,12 @@ Module setupUpdater
                 ' Optional means documents changed by this updater open without a warning where it
                 ' is not installed.
                 UpdaterRegistry.SetIsUpdaterOptional(updaterId, True)
-                Dim tagsluFilter As ElementFilter
-                tagsluFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
+                Dim keynoteTagsFilter As ElementFilter
+                keynoteTagsFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
 
                 ' Fires only when elements of this category are added, never when existing ones
                 ' are edited.
-                UpdaterRegistry.AddTrigger(updaterId, tagsluFilter, Element.GetChangeTypeElementAddition())
+                UpdaterRegistry.AddTrigger(updaterId, keynoteTagsFilter, Element.GetChangeTypeElementAddition())
             End If
         Catch ex As Exception
             MsgBox(ex.Message)
