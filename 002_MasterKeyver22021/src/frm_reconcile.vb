@@ -4,7 +4,7 @@ Public Class frm_reconcile
     Public mkElementsLst As New List(Of cl_ExistingRevitElements)
     Dim selNode As DevComponents.AdvTree.Node
     Public doc As Document
-    Dim keynotesAssigned As Object = False
+    Dim keynotesAssigned As Boolean = False
     Private Sub frm_reconcile_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         SharedCode.Logger("Starting Reconcile Form")
         For Each mkElm As cl_ExistingRevitElements In mkElementsLst
