@@ -41,7 +41,6 @@ Public Class KNTagsUpdater
                 e = SharedVars.SharedDroppedNode.Tag
 
                 If Not doc.IsFamilyDocument Then
-                    Dim s As String = Nothing
                     ids = data.GetAddedElementIds()
                     SharedVars.timer_attempts = 500
 
@@ -50,15 +49,13 @@ Public Class KNTagsUpdater
 
                         Dim IndependantTag As Element = doc.GetElement(Id)
 
-                        Dim Trans2 As New Transaction(doc, "Set Keynote")
-
                         Try
                             ' The same steps repeat for three parameters. An empty value is
                             ' overwritten silently, a different value needs the user's Yes, and an
                             ' equal value is set again unchanged. A failed read still lets the Set
                             ' run, and a failed Set moves on to the next parameter.
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140418, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.KEY_VALUE).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -76,7 +73,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140418, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.KEY_VALUE).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 
@@ -85,7 +82,7 @@ Public Class KNTagsUpdater
 
                         Try
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140421, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.KEYNOTE_PARAM).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -100,7 +97,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140421, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.KEYNOTE_PARAM).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 
@@ -108,7 +105,7 @@ Public Class KNTagsUpdater
 
                         Try
                             Try
-                                Dim val As String = IndependantTag.Parameter(CType(-1140422, BuiltInParameter)).AsString
+                                Dim val As String = IndependantTag.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).AsString
                                 If val <> "" Then
                                     'check if existing keynote is the same as new keynote
                                     If val <> e.KeynoteNo Then
@@ -123,7 +120,7 @@ Public Class KNTagsUpdater
 
                             End Try
 
-                            IndependantTag.Parameter(CType(-1140422, BuiltInParameter)).Set(e.KeynoteNo)
+                            IndependantTag.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).Set(e.KeynoteNo)
 
                         Catch ex As Exception
 
@@ -168,7 +165,6 @@ Public Class KNTagsUpdater
 
                 ' This branch runs the link data step only, with no keynote applied.
                 If Not doc.IsFamilyDocument Then
-                    Dim s As String = Nothing
                     ids = data.GetAddedElementIds()
 
                     For Each Id As ElementId In ids

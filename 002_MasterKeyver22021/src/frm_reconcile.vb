@@ -4,7 +4,7 @@ Public Class frm_reconcile
     Public mkElementsLst As New List(Of cl_ExistingRevitElements)
     Dim selNode As DevComponents.AdvTree.Node
     Public doc As Document
-    Dim keynotesAssigned As Object = False
+    Dim keynotesAssigned As Boolean = False
     Private Sub frm_reconcile_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         SharedCode.Logger("Starting Reconcile Form")
         For Each mkElm As cl_ExistingRevitElements In mkElementsLst
@@ -72,9 +72,9 @@ Public Class frm_reconcile
                         gr.Tag = Nothing
                         gr.Tag = (gs(0) & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
                     Else
-                        Dim kne = CType(gr.Tag, ElementId)
+                        Dim rowElementId = CType(gr.Tag, ElementId)
                         gr.Tag = Nothing
-                        gr.Tag = (kne.ToString & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
+                        gr.Tag = (rowElementId.ToString & "|" & "Leave Unassigned")                    'leave tag as Leave Unassigned
                     End If
 
                 Else
@@ -85,9 +85,9 @@ Public Class frm_reconcile
                             gr.Tag = Nothing
                             gr.Tag = (gs(0) & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
                         Else
-                            Dim kne = CType(gr.Tag, ElementId)
+                            Dim rowElementId = CType(gr.Tag, ElementId)
                             gr.Tag = Nothing
-                            gr.Tag = (kne.ToString & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
+                            gr.Tag = (rowElementId.ToString & "|" & "Remove Keynote")                    'leave tag as Remove Keynote
                         End If
 
                     Else
@@ -100,9 +100,9 @@ Public Class frm_reconcile
                             gr.Tag = Nothing
                             gr.Tag = (gs(0) & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
                         Else
-                            Dim kne = CType(gr.Tag, ElementId)
+                            Dim rowElementId = CType(gr.Tag, ElementId)
                             gr.Tag = Nothing
-                            gr.Tag = (kne.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
+                            gr.Tag = (rowElementId.ToString & "|" & AdvTree_KNTree.SelectedNode.Cells(1).Text)                'store element id and desired Keynote
                         End If
 
                     End If
@@ -211,7 +211,7 @@ Public Class frm_reconcile
                     a1.Text = vp.KeynoteNo
                     Dim a2 As New DevComponents.AdvTree.Cell
                     a2.Text = ""
-                    If vp.KeynoteText <> "" Then a2.Text = " - " & vp.KeynoteText.ToString
+                    If vp.KeynoteText <> "" Then a2.Text = " - " & vp.KeynoteText
                     a1.Editable = False
 
                     ' Under a "WS" parent, the description cell is locked against editing.

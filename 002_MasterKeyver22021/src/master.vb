@@ -129,8 +129,8 @@ Public Class ExtApp : Implements IExternalApplication
             createDataSchema()
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
-            MsgBox(ex.StackTrace.ToString)
+            MsgBox(ex.Message)
+            MsgBox(ex.StackTrace)
         End Try
     End Sub
 
@@ -283,7 +283,7 @@ Public Class ExtApp : Implements IExternalApplication
         SharedVars.debugSW.WriteLine()
         SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().GetName().Version.ToString() & " - MK2016")
         SharedVars.debugSW.WriteLine()
-        SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().Location.ToString)
+        SharedVars.debugSW.WriteLine([Assembly].GetExecutingAssembly().Location)
         SharedVars.debugSW.WriteLine("==============================================")
         SharedVars.debugSW.WriteLine()
         SharedVars.debugSW.Close()
@@ -339,7 +339,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         SharedVars.docPaneID = New DockablePaneId(panelID)
 
-        uiApp.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", CType(mkd_NewUI, IDockablePaneProvider))
+        uiApp.RegisterDockablePane(SharedVars.docPaneID, "MasterKey", mkd_NewUI)
 
         ' the external resource service holds all the references (relative file paths) to external resources
         ' it lets the Revit server host the content of the generic data model on behalf of different 
@@ -396,25 +396,25 @@ Public Class ExtApp : Implements IExternalApplication
             ' Matching is by prefix on the dialog id. Each dialog has its own Try so a failure
             ' overriding one does not skip the other, and OverrideResult's return value is logged.
             If args.DialogId.StartsWith("TaskDialog_External_Resource_Missing_Addins") Then
-                Dim result As Boolean = args.OverrideResult(1)
+                Dim result As Boolean = args.OverrideResult(TaskDialogResult.Ok)
                 Logger("Dialog was closed => " + result.ToString)
             End If
 
         Catch ex As Exception
             Logger("Dialog closing failed")
-            Logger(ex.Message.ToString)
+            Logger(ex.Message)
         End Try
 
         Try
             If args.DialogId.StartsWith("TaskDialog_Update_Resource") Then
-                Dim result As Boolean = args.OverrideResult(1001)
+                Dim result As Boolean = args.OverrideResult(TaskDialogResult.CommandLink1)
                 Logger("Dialog TaskDialog_Update_Resource was closed => " + result.ToString)
 
             End If
 
         Catch ex As Exception
             Logger("Dialog closing failed")
-            Logger(ex.Message.ToString)
+            Logger(ex.Message)
         End Try
 
     End Sub
@@ -509,17 +509,11 @@ Public Class ExtApp : Implements IExternalApplication
 
             'disable the external resource so it does not interfere with users
             ' while model is loading
-            externalResourceService.RemoveServer(CType(SharedVars.mkServer, Autodesk.Revit.DB.ExternalService.IExternalServer).GetServerId)
+            externalResourceService.RemoveServer(SharedVars.mkServer.GetServerId)
 
         Catch ex As Exception
 
         End Try
-
-        'look for missing addins msg closure
-        Dim msgSearchStrings As New List(Of String)
-        msgSearchStrings.Add("Missing")
-        msgSearchStrings.Add("frmClose")
-
 
         SharedVars.isDocOpening = True
 
@@ -532,8 +526,6 @@ Public Class ExtApp : Implements IExternalApplication
             Logger("Doc Opened => " + args.Document.PathName)
 
 
-            Dim uiApp As Autodesk.Revit.ApplicationServices.Application = TryCast(sender, Autodesk.Revit.ApplicationServices.Application)
-
             Try
 
                 Dim externalResourceService = Autodesk.Revit.DB.ExternalService.ExternalServiceRegistry.GetService(Autodesk.Revit.DB.ExternalService.ExternalServices.BuiltInExternalServices.ExternalResourceService)
@@ -542,10 +534,10 @@ Public Class ExtApp : Implements IExternalApplication
                 End If
                 'add the server and the link between server and command back to the Revit environment
 
-                externalResourceService.AddServer(CType(SharedVars.mkServer, Autodesk.Revit.DB.ExternalService.IExternalServer))
+                externalResourceService.AddServer(SharedVars.mkServer)
 
             Catch ex As Exception
-                Logger(ex.Message.ToString + vbCrLf + ex.StackTrace.ToString)
+                Logger(ex.Message + vbCrLf + ex.StackTrace)
             End Try
 
             ' Without stored credentials the pane is hidden. This needs SharedVars.formapp from
@@ -560,7 +552,7 @@ Public Class ExtApp : Implements IExternalApplication
 
         Catch ex As Exception
 
-            Logger(ex.Message.ToString + vbCrLf + ex.StackTrace.ToString)
+            Logger(ex.Message + vbCrLf + ex.StackTrace)
             Return Autodesk.Revit.UI.Result.Succeeded
         End Try
     End Function

@@ -20,15 +20,15 @@ Module setupUpdater
                 ' Optional means documents changed by this updater open without a warning where it
                 ' is not installed.
                 UpdaterRegistry.SetIsUpdaterOptional(updaterId, True)
-                Dim tagsluFilter As ElementFilter
-                tagsluFilter = New ElementCategoryFilter(CType(-2005029, BuiltInCategory))
+                Dim keynoteTagsFilter As ElementFilter
+                keynoteTagsFilter = New ElementCategoryFilter(BuiltInCategory.OST_KeynoteTags)
 
                 ' Fires only when elements of this category are added, never when existing ones
                 ' are edited.
-                UpdaterRegistry.AddTrigger(updaterId, tagsluFilter, Element.GetChangeTypeElementAddition())
+                UpdaterRegistry.AddTrigger(updaterId, keynoteTagsFilter, Element.GetChangeTypeElementAddition())
             End If
         Catch ex As Exception
-            MsgBox(ex.Message.ToString)
+            MsgBox(ex.Message)
         End Try
 
     End Sub
