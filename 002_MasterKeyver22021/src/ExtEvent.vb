@@ -213,10 +213,10 @@ Public Class ExtEvent
                         ' rolls back alone and the others are still written.
                         Try
                             trans_orphan.Start()
-                            Dim KeynoteValue As String = elem.Parameter(CType(-1140418, BuiltInParameter)).AsString
+                            Dim KeynoteValue As String = elem.Parameter(BuiltInParameter.KEY_VALUE).AsString
                             ' A value already set to "Orphaned" is left as it is.
                             If KeynoteValue <> "Orphaned" Then
-                                elem.Parameter(CType(-1140418, BuiltInParameter)).[Set]("Removed")
+                                elem.Parameter(BuiltInParameter.KEY_VALUE).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
                                 trans_orphan.RollBack()
@@ -228,9 +228,9 @@ Public Class ExtEvent
 
                         Try
                             trans_orphan.Start()
-                            Dim ItemDescrip As String = elem.Parameter(CType(-1140421, BuiltInParameter)).AsString
+                            Dim ItemDescrip As String = elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).AsString
                             If ItemDescrip <> "Orphaned" Then
-                                elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Removed")
+                                elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Removed")
                                 trans_orphan.Commit()
                             Else
                                 trans_orphan.RollBack()
@@ -273,7 +273,7 @@ Public Class ExtEvent
                                 Try
                                     trans_orphan.Start()
 
-                                    elem.Parameter(CType(-1140418, BuiltInParameter)).[Set]("Removed")
+                                    elem.Parameter(BuiltInParameter.KEY_VALUE).[Set]("Removed")
                                     trans_orphan.Commit()
                                 Catch ex As Exception
                                     trans_orphan.RollBack()
@@ -281,7 +281,7 @@ Public Class ExtEvent
                                 Try
                                     trans_orphan.Start()
 
-                                    elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Removed")
+                                    elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Removed")
                                     trans_orphan.Commit()
                                 Catch ex As Exception
                                     trans_orphan.RollBack()
@@ -309,7 +309,7 @@ Public Class ExtEvent
                                 Try
                                     trans_orphan.Start()
 
-                                    elem.Parameter(CType(-1140418, BuiltInParameter)).[Set]("Duplicate WS")
+                                    elem.Parameter(BuiltInParameter.KEY_VALUE).[Set]("Duplicate WS")
                                     trans_orphan.Commit()
                                 Catch ex As Exception
                                     trans_orphan.RollBack()
@@ -317,7 +317,7 @@ Public Class ExtEvent
                                 Try
                                     trans_orphan.Start()
 
-                                    elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Duplicate WS")
+                                    elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Duplicate WS")
                                     trans_orphan.Commit()
                                 Catch ex As Exception
                                     trans_orphan.RollBack()
@@ -345,7 +345,7 @@ Public Class ExtEvent
                                     Try
                                         trans_orphan.Start()
 
-                                        elem.Parameter(CType(-1140418, BuiltInParameter)).[Set](k.KeynoteNo)
+                                        elem.Parameter(BuiltInParameter.KEY_VALUE).[Set](k.KeynoteNo)
                                         trans_orphan.Commit()
                                     Catch ex As Exception
                                         trans_orphan.RollBack()
@@ -353,7 +353,7 @@ Public Class ExtEvent
                                     Try
                                         trans_orphan.Start()
 
-                                        elem.Parameter(CType(-1140421, BuiltInParameter)).[Set](k.KeynoteNo)
+                                        elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set](k.KeynoteNo)
                                         trans_orphan.Commit()
                                     Catch ex As Exception
                                         trans_orphan.RollBack()
@@ -545,7 +545,7 @@ Public Class ExtEvent
 
                     End Try
                     Try
-                        elem.Parameter(CType(-1140421, BuiltInParameter)).[Set]("Orphaned")
+                        elem.Parameter(BuiltInParameter.KEYNOTE_PARAM).[Set]("Orphaned")
                     Catch ex As Exception
 
                     End Try
