@@ -37,13 +37,13 @@ Public Class ExtEventPlaceKeynote
                 ' dialog, after Execute returns.
                 closeKNDialog()
                 If My.Settings.sIsElementMode = "Element" Then
-                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(35158)
+                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(PostableCommand.ElementKeynote)
                     uiDocument.Application.PostCommand(placeId)
                 ElseIf My.Settings.sIsElementMode = "Material" Then
-                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(35159)
+                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(PostableCommand.MaterialKeynote)
                     uiDocument.Application.PostCommand(placeId)
                 ElseIf My.Settings.sIsElementMode = "User" Then
-                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(35160)
+                    Dim placeId As RevitCommandId = RevitCommandId.LookupPostableCommandId(PostableCommand.UserKeynote)
                     uiDocument.Application.PostCommand(placeId)
                 End If
             End If
@@ -75,15 +75,15 @@ Public Class ExtEventPlaceKeynote
             Try
                 ' Each parameter is set in its own Try so a tag lacking one still receives the
                 ' others.
-                tagEle.Parameter(-1140418).Set(selNode.Name)
+                tagEle.Parameter(BuiltInParameter.KEY_VALUE).Set(selNode.Name)
             Catch ex As Exception
             End Try
             Try
-                tagEle.Parameter(-1140421).Set(selNode.Name)
+                tagEle.Parameter(BuiltInParameter.KEYNOTE_PARAM).Set(selNode.Name)
             Catch ex As Exception
             End Try
             Try
-                tagEle.Parameter(-1140422).Set(selNode.Name)
+                tagEle.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).Set(selNode.Name)
             Catch ex As Exception
             End Try
 
