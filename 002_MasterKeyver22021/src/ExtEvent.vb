@@ -165,7 +165,7 @@ Public Class ExtEvent
     ''' </summary>
     Public Function EnumWindowsProc(ByVal hwnd As Integer, ByVal lParam As Integer) As [Boolean]
         Dim sb As New Text.StringBuilder(256)
-        Dim length As Integer = User32.GetWindowText(hwnd, sb, sb.Capacity)
+        User32.GetWindowText(hwnd, sb, sb.Capacity)
         Dim windowTitle As String = sb.ToString
         If windowTitle.Length = 0 Then
             Return True ' continue enumeration 

@@ -53,7 +53,6 @@ Public Class ExtEventPlaceKeynote
     End Sub
 
     Private Sub adduserKeynotes(document As UIDocument)
-        Dim tag As Element
         Dim tagId As Reference
         Dim elementIds As Collections.Generic.ICollection(Of ElementId)
         elementIds = document.Selection.GetElementIds
@@ -61,7 +60,6 @@ Public Class ExtEventPlaceKeynote
         document.Selection.SetElementIds(New List(Of ElementId))
         elementIds.Clear()
         tagId = Nothing
-        tag = Nothing
         Dim T As New Transaction(document.Document, "Set Keynote")
         Try
             ' PickObject throws when the user presses ESC, so nothing below runs and no
@@ -93,9 +91,9 @@ Public Class ExtEventPlaceKeynote
 
     End Sub
     Public Function EnumWindowsProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
-        Dim className As New StringBuilder(256)
-        Dim ret As Integer = User32.GetWindowText(hwnd, className, className.Capacity)
-        Dim winTitle As String = className.ToString
+        Dim titleBuffer As New StringBuilder(256)
+        User32.GetWindowText(hwnd, titleBuffer, titleBuffer.Capacity)
+        Dim winTitle As String = titleBuffer.ToString
         ' Returning True moves EnumWindows to the next window; False stops the enumeration.
         If winTitle.Length = 0 Then Return True
         If winTitle.StartsWith("Keynotes - [MasterKey 2016://") Then
@@ -106,9 +104,9 @@ Public Class ExtEventPlaceKeynote
         Return False
     End Function
     Public Function EnumChildProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
-        Dim className As New StringBuilder(256)
-        User32.GetWindowText(hwnd, className, className.Capacity)
-        Dim winTitle As String = className.ToString
+        Dim titleBuffer As New StringBuilder(256)
+        User32.GetWindowText(hwnd, titleBuffer, titleBuffer.Capacity)
+        Dim winTitle As String = titleBuffer.ToString
         If winTitle.Length = 0 Then Return True
 
         If winTitle = "Cancel" Then

@@ -120,7 +120,7 @@ Public Class IDropEvent
         ' Titles longer than 256 characters are truncated, but the prefix check only needs the
         ' start.
         Dim sb As New System.Text.StringBuilder(256)
-        Dim res As Integer = User32.GetWindowText(hwnd, sb, sb.Capacity)
+        User32.GetWindowText(hwnd, sb, sb.Capacity)
 
         Dim windowText As String = sb.ToString()
 
@@ -144,7 +144,7 @@ Public Class IDropEvent
     Public Function EnumChildProc(ByVal hwnd As Integer, ByVal lParam As Integer) As Boolean
 
         Dim sb As New System.Text.StringBuilder(256)
-        Dim res As Integer = User32.GetWindowText(hwnd, sb, sb.Capacity)
+        User32.GetWindowText(hwnd, sb, sb.Capacity)
         Dim windowText As String = sb.ToString()
 
         If windowText.Length = 0 Then
@@ -160,11 +160,11 @@ Public Class IDropEvent
         End If
 
         ' A pressed state followed by a button down and up acts as a click on the Cancel button.
-        Dim x = User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
+        User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
 
-        Dim resu = User32.SendMessage(hwnd, User32.WM_LBUTTONDOWN, 0, 0)
-        Dim result = User32.SendMessage(hwnd, User32.WM_LBUTTONUP, 0, 0)
-        x = User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
+        User32.SendMessage(hwnd, User32.WM_LBUTTONDOWN, 0, 0)
+        User32.SendMessage(hwnd, User32.WM_LBUTTONUP, 0, 0)
+        User32.SendMessage(hwnd, User32.BM_SETSTATE, 1, 0)
 
         ' Clearing timer2 ends polling, and the next closeKNDialog call creates a new timer.
         timer2.Stop()
@@ -225,18 +225,18 @@ Public Class IDropEvent
             ' Commit.
             Try
                 tag.Parameter(BuiltInParameter.KEY_VALUE).Set(selNode.Name)
-            Catch bi As Exception
+            Catch ex As Exception
             End Try
             Try
                 tag.Parameter(BuiltInParameter.KEYNOTE_PARAM).Set(selNode.Name)
-            Catch bi As Exception
+            Catch ex As Exception
             End Try
             Try
                 tag.Parameter(BuiltInParameter.REFERENCE_KEYNOTE).Set(selNode.Name)
-            Catch bi As Exception
+            Catch ex As Exception
             End Try
             trans.Commit()
-        Catch op As Exception
+        Catch ex As Exception
 
         End Try
     End Sub
