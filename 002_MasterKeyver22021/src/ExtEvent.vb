@@ -385,7 +385,7 @@ Public Class ExtEvent
             ' Any exception that escapes the per-parameter handlers ends the loop, and the
             ' remaining elements are not processed.
             trans_orphan.RollBack()
-            SharedCode.Logger(ex.Message.ToString + vbCrLf + ex.StackTrace.ToString)
+            SharedCode.Logger(ex.Message + vbCrLf + ex.StackTrace)
         End Try
         ' The dialog opens only for a reconcile the user requested; the flag is cleared below
         ' either way, so it opens at most once per request.
@@ -410,7 +410,7 @@ Public Class ExtEvent
                     ffm.ShowDialog()
                 End If
             Catch ex As Exception
-                SharedCode.Logger(ex.Message.ToString)
+                SharedCode.Logger(ex.Message)
             End Try
 
         End If
@@ -450,7 +450,7 @@ Public Class ExtEvent
         Catch ex As Exception
             If transaction4 IsNot Nothing AndAlso transaction4.GetStatus() = TransactionStatus.Started Then transaction4.RollBack()
             SharedVars.ManRefresh = False
-            SharedCode.Logger(ex.Message.ToString & vbCrLf & ex.StackTrace.ToString)
+            SharedCode.Logger(ex.Message & vbCrLf & ex.StackTrace)
         End Try
 
         Try
@@ -469,7 +469,6 @@ Public Class ExtEvent
     ''' </summary>
     Private Sub changeResource2(doc As Document)
         Dim table As KeynoteTable = KeynoteTable.GetKeynoteTable(doc)
-        Dim results As KeyBasedTreeEntriesLoadResults = New KeyBasedTreeEntriesLoadResults()
 
 
         Dim transaction4 As Transaction = New Transaction(doc, "Reload")
@@ -483,16 +482,16 @@ Public Class ExtEvent
         Dim browserData As ExternalResourceBrowserData = New ExternalResourceBrowserData(doc, New Guid("c0de18ec-d48b-4db5-9403-c3362db09fe9"), "/", externalResourceMatchOptions)
 
         Dim prefs As Dictionary(Of String, String) = New Dictionary(Of String, String)()
-        Dim pguid As String = ""
+        Dim projName As String = ""
         Try
-            Dim itemDescrip As String = SharedCode.readPGUIDData(pguid)
+            SharedCode.readPGUIDData(projName)
             ' The Integer 1 becomes the string "1" through implicit conversion before it is stored
             ' as the DBKey preference.
             Dim DBkey As String = 1
 
             prefs("DBKey") = DBkey
-            ' The resource name is the project GUID read above, plus ".txt".
-            browserData.AddResource(pguid & ".txt", KeynotesDatabase.CurrentVersion, prefs)
+            ' The resource name is the project and spec name read above, plus ".txt".
+            browserData.AddResource(projName & ".txt", KeynotesDatabase.CurrentVersion, prefs)
         Catch ex As Exception
 
         End Try
