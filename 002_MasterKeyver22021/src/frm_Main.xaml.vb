@@ -225,10 +225,10 @@ Public Class frm_Main
                             masterKNNode = ktag
 
                             For Each nd As Xml.XmlNode In ndList
-                                For Each nWorkSecurity As Xml.XmlNode In nd.ChildNodes
+                                For Each nWorkSection As Xml.XmlNode In nd.ChildNodes
                                     Dim wsLine As New List(Of String)
 
-                                    For Each NewXMLElemnt As Xml.XmlElement In nWorkSecurity.ChildNodes
+                                    For Each NewXMLElemnt As Xml.XmlElement In nWorkSection.ChildNodes
                                         wsLine.Add(NewXMLElemnt.InnerText)
                                     Next
                                     Dim subnode As New TreeViewItem
@@ -236,7 +236,7 @@ Public Class frm_Main
                                     subnode.Tag = wsLine(1) & wsLine(2)
                                     ktag.Items.Add(subnode)
                                     'get clause tage and create tree node and append...
-                                    For Each nClause As Xml.XmlNode In nWorkSecurity.ChildNodes
+                                    For Each nClause As Xml.XmlNode In nWorkSection.ChildNodes
                                         If nClause.Name = "Clauses" Then
                                             For Each ctChild As Xml.XmlNode In nClause.ChildNodes
                                                 Dim oneclause As List(Of String) = New List(Of String)
@@ -433,12 +433,12 @@ Public Class frm_Main
             keyNotecol = Split(newKN, "*", -1, CompareMethod.Binary)
             Dim NewKeyNote As String = keyNotecol(0),
                  NewKeyNoteDesc As String = keyNotecol(1)
-            Dim chileNodeTcol0Tag As String = keyNotecol(2)
+            Dim newKNLevel As String = keyNotecol(2)
             ' The default is a sibling of the selected node. Level "1" moves one level up to the
             ' grandparent, and "2" makes the new keynote a child of the selected node.
-            If chileNodeTcol0Tag = "1" Then
+            If newKNLevel = "1" Then
                 parentNode = parentNode.Parent
-            ElseIf chileNodeTcol0Tag = "2" Then
+            ElseIf newKNLevel = "2" Then
                 parentNode = selectedNode
             End If
 
@@ -461,10 +461,10 @@ Public Class frm_Main
             orderSubNodes(parentNode)
             ' Appending at the end is enough: children are found by matching the parent-key column
             ' anywhere in the file, and the end is always after the user marker.
-            Dim sReader As StreamWriter = New StreamWriter(docKNPathLoc, True) 'APPEND TEXT
-            sReader.WriteLine(NewKeyNote + vbTab + NewKeyNoteDesc + vbTab + parentNode.Tag(0))
+            Dim sWriter As StreamWriter = New StreamWriter(docKNPathLoc, True) 'APPEND TEXT
+            sWriter.WriteLine(NewKeyNote + vbTab + NewKeyNoteDesc + vbTab + parentNode.Tag(0))
 
-            sReader.Close()
+            sWriter.Close()
             showKNOutOfDateDialog()
 
         Catch ex As Exception
@@ -790,12 +790,12 @@ line:
                 masterKNNode = ktag
 
                 For Each nd As Xml.XmlNode In ndList
-                    For Each nWorkSecurity As Xml.XmlNode In nd.ChildNodes
+                    For Each nWorkSection As Xml.XmlNode In nd.ChildNodes
 
                         Dim oneLine As New List(Of String)
 
 
-                        For Each NewXMLElemnt As Xml.XmlElement In nWorkSecurity.ChildNodes
+                        For Each NewXMLElemnt As Xml.XmlElement In nWorkSection.ChildNodes
                             oneLine.Add(NewXMLElemnt.InnerText)
                         Next
 
@@ -810,7 +810,7 @@ line:
                         subnode.Tag = oneLine(1) & oneLine(2)
                         ktag.Items.Add(subnode)
                         sWriter.WriteLine(oneLine(1) & oneLine(2) & vbTab & txtFormater(oneLine(3) & vbTab & "Dortedex Clauses"))
-                        For Each nClause As Xml.XmlNode In nWorkSecurity.ChildNodes
+                        For Each nClause As Xml.XmlNode In nWorkSection.ChildNodes
                             If nClause.Name = "Clauses" Then
                                 For Each ctChild As Xml.XmlNode In nClause.ChildNodes
 
@@ -852,9 +852,9 @@ line:
             ' The merged lines are appended after a fresh user marker, so refreshKBPallette reads
             ' them as user keynotes.
             If compareKN = True Then
-                Dim builduserKN As Boolean = TD_MergeQuestion() 'This method seems long for someting so simple. Maybe could be shorted but need it working
+                Dim mergeUserKN As Boolean = TD_MergeQuestion() 'This method seems long for someting so simple. Maybe could be shorted but need it working
                 ' first.
-                If builduserKN = True Then
+                If mergeUserKN = True Then
 
                     Dim sWriter As New StreamWriter(docKNPathLoc, True) 'APPEND TEXT
                     sWriter.WriteLine("#User Specific Keynotes")
@@ -985,9 +985,9 @@ line:
 
             Dim ndWSList As Xml.XmlNodeList = sDocBackup.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
             For Each nWSXML As Xml.XmlNode In ndWSList
-                For Each nWorkSecurity As Xml.XmlNode In nWSXML.ChildNodes
+                For Each nWorkSection As Xml.XmlNode In nWSXML.ChildNodes
                     Dim WSGuid As String = Nothing
-                    For Each NewXMLElemnt As Xml.XmlElement In nWorkSecurity.ChildNodes
+                    For Each NewXMLElemnt As Xml.XmlElement In nWorkSection.ChildNodes
                         WSGuid = NewXMLElemnt.InnerText
                         Exit For
                     Next
@@ -1001,7 +1001,7 @@ line:
                     End If
 
 
-                    For Each nClause As Xml.XmlNode In nWorkSecurity.ChildNodes
+                    For Each nClause As Xml.XmlNode In nWorkSection.ChildNodes
 
                         If nClause.Name = "Clauses" Then
 
@@ -1050,13 +1050,13 @@ line:
 
         Dim ndWSList As Xml.XmlNodeList = sDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
         For Each nWSXML As Xml.XmlNode In ndWSList
-            For Each nWorkSecurity As Xml.XmlNode In nWSXML.ChildNodes
-                For Each wsChild As Xml.XmlElement In nWorkSecurity.ChildNodes
+            For Each nWorkSection As Xml.XmlNode In nWSXML.ChildNodes
+                For Each wsChild As Xml.XmlElement In nWorkSection.ChildNodes
 
-                    For Each NewXMLElement As Xml.XmlNode In nWorkSecurity.ChildNodes
+                    For Each NewXMLElement As Xml.XmlNode In nWorkSection.ChildNodes
 
                         Dim oneLine As New List(Of String)
-                        For Each NewXMLElemnt As Xml.XmlElement In nWorkSecurity.ChildNodes
+                        For Each NewXMLElemnt As Xml.XmlElement In nWorkSection.ChildNodes
                             oneLine.Add(NewXMLElemnt.InnerText)
                         Next
 
@@ -1113,9 +1113,9 @@ line:
 
         Dim ndWSList As Xml.XmlNodeList = sDoc.SelectNodes("SpecDataResponse/SpecData/Specification/WorkSections")
         For Each nWSXML As Xml.XmlNode In ndWSList
-            For Each nWorkSecurity As Xml.XmlNode In nWSXML.ChildNodes
+            For Each nWorkSection As Xml.XmlNode In nWSXML.ChildNodes
 
-                For Each NewXMLElemnt As Xml.XmlElement In nWorkSecurity.ChildNodes
+                For Each NewXMLElemnt As Xml.XmlElement In nWorkSection.ChildNodes
                     If WS_GUID = NewXMLElemnt.InnerText Then
                         Return True
                     End If
@@ -1410,18 +1410,18 @@ line:
         Dim cms As New ContextMenu()
         Dim mi = New MenuItem()
         Dim mi2 = New MenuItem
-        Dim miAddKN = New MenuItem()
+        Dim miEditKN = New MenuItem()
         mi.Header = "Add Keynote"
         AddHandler mi.Click, AddressOf addKN_Click
 
         mi2.Header = "Remove Keynote"
         AddHandler mi2.Click, AddressOf removeKN_Click
 
-        miAddKN.Header = "Edit Keynote"
+        miEditKN.Header = "Edit Keynote"
 
         cms.Items.Add(mi)
         cms.Items.Add(mi2)
-        cms.Items.Add(miAddKN)
+        cms.Items.Add(miEditKN)
         Return cms
     End Function
 
