@@ -31,7 +31,7 @@ Public Class frm_Main
         Try
 
             'Passing Current Pane to Frame Work Element
-            data.FrameworkElement = TryCast(Me, FrameworkElement)
+            data.FrameworkElement = Me
 
             'Setting Pane Position
             data.InitialState.DockPosition = DockPosition.Floating
@@ -49,8 +49,6 @@ Public Class frm_Main
             ' Hook up the Elapsed event for the timer.  
             aTimer.Enabled = True
             AddHandler aTimer.Elapsed, AddressOf OnTimedEvent
-
-            Dim ri As New Autodesk.Internal.InfoCenter.ResultItem
 
         Catch e As Exception
             shared_Error.errorReport(e)
@@ -115,7 +113,6 @@ Public Class frm_Main
             Dim oneLine As String
             If docKNPathLoc <> "" Then
                 If File.Exists(docKNPathLoc) Then
-                    Dim boolRead As Boolean = False
                     Dim sReader As New StreamReader(docKNPathLoc)
                     oneLine = sReader.ReadLine
                     Dim knNode = New TreeViewItem
@@ -953,8 +950,6 @@ line:
     Private Sub clauseNodeMouseDown(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim ss As TreeViewItem = e.Source
 
-        Dim parentNode As TreeViewItem = ss.Parent
-
 
         Dim dropEvent As New IDropEvent
         UIApplication.DoDragDrop(ss, dropEvent)
@@ -967,7 +962,6 @@ line:
     Private Sub clauseUserNodeMouseDown(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim ss As TreeViewItem = e.Source
 
-        Dim parentNode As TreeViewItem = ss.Parent
         Dim dropEvent As New IDropEvent
         dropEvent.user = True
         UIApplication.DoDragDrop(ss, dropEvent)
@@ -1064,7 +1058,6 @@ line:
 
 
                             For Each nClause As Xml.XmlNode In NewXMLElement.ChildNodes
-                                Dim ClauseGuid As String = Nothing
                                 Dim oneclause As New List(Of String)
                                 For Each NewXMLElemnt As Xml.XmlElement In nClause.ChildNodes
                                     oneclause.Add(NewXMLElemnt.InnerText)
@@ -1080,7 +1073,7 @@ line:
                                         Return True
 
 
-                                    ElseIf CL_Text <> oneclause(2).ToString Then
+                                    ElseIf CL_Text <> oneclause(2) Then
                                         'This is the bool that will stop the kn to be reloaded down the method in updateWS
                                         reloadKNFile = True
                                         Return True

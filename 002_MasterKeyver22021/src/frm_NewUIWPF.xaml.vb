@@ -11,7 +11,7 @@ Public Class frm_NewUIWPF
 
     Private Sub SetupDockablePane(ByVal data As DockablePaneProviderData) Implements IDockablePaneProvider.SetupDockablePane
         Try
-            data.FrameworkElement = TryCast(Me, FrameworkElement)
+            data.FrameworkElement = Me
 
             ' The form is made and loaded here, in an API context, because its Load creates the
             ' external events.
