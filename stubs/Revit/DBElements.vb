@@ -4,9 +4,8 @@
 Namespace Autodesk.Revit.DB
 
     ''' <summary>
-    ''' Built-in parameters. KEY_VALUE, KEYNOTE_PARAM and REFERENCE_KEYNOTE take the raw numbers that
-    ''' the add-in writes in parallel to them (-1140418, -1140421, -1140422); -1140423 (keynote source,
-    ''' "User") is used by number only.
+    ''' Built-in parameters, by the host's numbers; -1140423 (keynote source, "User") has no name here
+    ''' and is used by number only.
     ''' </summary>
     Public Enum BuiltInParameter As Integer
         KEY_VALUE = -1140418
