@@ -261,7 +261,7 @@ Public Class frm_Main
 
                                     Next
 
-                                Next 'NewnXMLWorkSecurity
+                                Next 'nWorkSection
                             Next  'nSpecWorkSections
 
                             Dim UserKN = New TreeViewItem()
@@ -1023,7 +1023,7 @@ line:
                         End If
 
                     Next
-                Next 'NewnXMLWorkSecurity
+                Next 'nWorkSection
 
             Next  'nSpecWorkSections
             handler.bttonClick = "ClausesChecked"
@@ -1089,7 +1089,7 @@ line:
                         End If
 
                     Next
-                Next 'NewnXMLWorkSecurity
+                Next 'nWorkSection
             Next  'nSpecWorkSections
         Next
 
